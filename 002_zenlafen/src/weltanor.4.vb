@@ -419,10 +419,10 @@ Partial Public Class weltanor
                 My.Computer.FileSystem.CopyFile(CurDir() & "\reset.log", regValueCL & "Logs\FSAV\reset.log", True)
             End If
 
-            If My.Computer.FileSystem.FileExists(CurDir() & "\logfile.log") Then
+            If My.Computer.FileSystem.FileExists(CurDir() & "\Logfile.log") Then
                 inst.LogEvt("Logfile.log", "Collect Logs ", "DbgTools Log copied")
                 inst.LogEvt("Logfile.log", "Collect Logs ", "Calling Support Tool to create fsdiag package")
-                My.Computer.FileSystem.CopyFile(CurDir() & "\logfile.log", regValueCL & "Logs\FSAV\dbgtools.log", True)
+                My.Computer.FileSystem.CopyFile(CurDir() & "\Logfile.log", regValueCL & "Logs\FSAV\dbgtools.log", True)
             Else
                 inst.LogEvt("Logfile.log", "Collect Logs ", "Calling Support Tool to create fsdiag package")
             End If

@@ -147,9 +147,9 @@ Partial Public Class weltanor
         Dim log_time As String = DateTime.Now.ToString("HH:mm:ss")
         Dim log_space As Char = " "c
         Dim logfile As New dbgtool() 'CLASS dbgtool
-        If My.Computer.FileSystem.FileExists(varCD & "\logfile.log") = True Then
+        If My.Computer.FileSystem.FileExists(varCD & "\Logfile.log") = True Then
             ' Starting a file path opens the log in the program associated with .log files.
-            System.Diagnostics.Process.Start(varCD & "\logfile.log")
+            System.Diagnostics.Process.Start(varCD & "\Logfile.log")
         Else
             MsgBox("Logfile.log could not be found.", MsgBoxStyle.Information, "File not found")
             logfile.LogEvt("Logfile.log", "LOGFILE ", "Logfile.log not found")

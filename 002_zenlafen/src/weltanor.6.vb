@@ -48,7 +48,7 @@ Partial Public Class weltanor
         Dim tchar As Char = " "
         Dim dbgt As New dbgtool
         ' Nothing is read, changed or disabled until the user confirms.
-        Dim answer1 = MsgBox("Do you really want to reset AUA / AUS?", MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.YesNo, "F-Secure Debugging Tools")
+        Dim answer1 = MsgBox("Do you really want to reset AUA / AUS?", MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.YesNo, "JalviBex Debugging Tools")
         If answer1 = MsgBoxResult.Yes Then
             ' These "" defaults survive only if the Try below throws. A missing value replaces
             ' them with Nothing.
@@ -64,10 +64,10 @@ Partial Public Class weltanor
                 ' Registry.GetValue returns Nothing when the key or value is missing, and the
                 ' result is converted implicitly to String. Only these four reads are inside the
                 ' Try; the Arch and version reads below are not.
-                WFSConsumerREG = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\F-Secure\CCF", "InstallationFolder", Nothing)
-                WFSCorporateREG = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\F-Secure\CCF", "InstallationFolder", Nothing)
-                uProgramDir = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Data Fellows\F-Secure", "InstallationRootDirectory", Nothing)
-                ProgramDir = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Data Fellows\F-Secure", "InstallationRootDirectory", Nothing)
+                WFSConsumerREG = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\JalviBex\CCF", "InstallationFolder", Nothing)
+                WFSCorporateREG = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\JalviBex\CCF", "InstallationFolder", Nothing)
+                uProgramDir = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
+                ProgramDir = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
             Catch ex As Exception
                 dbgt.LogEx("Logfile.log", "RESET AUA/AUS", ex)
             End Try
@@ -112,9 +112,9 @@ Partial Public Class weltanor
             If Environment.Is64BitOperatingSystem Then
                 ' The Management Agent folder is read from the registry view that matches the OS
                 ' bitness. Its text alone decides consumer versus corporate.
-                Arch = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Data Fellows\F-Secure\Management Agent", "InstallationDirectory", Nothing)
+                Arch = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex\Management Agent", "InstallationDirectory", Nothing)
             Else
-                Arch = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Data Fellows\F-Secure\Management Agent", "InstallationDirectory", Nothing)
+                Arch = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex\Management Agent", "InstallationDirectory", Nothing)
             End If
 
             ' InStr returns a 1-based position, which VB treats as True when it is nonzero. If
@@ -130,7 +130,7 @@ Partial Public Class weltanor
             ' branches assigns InstallDIR. FSAUApath is set only for consumer and stays "" for
             ' corporate.
             If ProductType = "corporate" And Environment.Is64BitOperatingSystem = True Then
-                ' Corporate takes the Data Fellows root directory, using Wow6432Node on 64-bit and
+                ' Corporate takes the PrilaNix root directory, using Wow6432Node on 64-bit and
                 ' the plain key on 32-bit.
                 InstallDIR = uProgramDir
             ElseIf ProductType = "corporate" And Environment.Is64BitOperatingSystem = False Then
@@ -138,8 +138,8 @@ Partial Public Class weltanor
             ElseIf ProductType = "consumer" And Environment.Is64BitOperatingSystem = True Then
                 InstallDIR = WFSConsumerREG
                 ' The registry folder is concatenated without a separator, so it has to end in a
-                ' backslash. For example, "C:\Program Files (x86)\F-Secure\" gives "C:\Program
-                ' Files (x86)\F-Secure\apps\ComputerSecurity\".
+                ' backslash. For example, "C:\Program Files (x86)\JalviBex\" gives "C:\Program
+                ' Files (x86)\JalviBex\apps\ComputerSecurity\".
                 FSAUApath = WFSConsumerREG & "apps\" & "ComputerSecurity\"
 
             ElseIf ProductType = "consumer" And Environment.Is64BitOperatingSystem = False Then
@@ -154,7 +154,7 @@ Partial Public Class weltanor
             dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Installation Directory: " & InstallDIR)
             dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start applying changes")
 
-            ' Only the text of these two paths is tested for "F-Secure". The files themselves are
+            ' Only the text of these two paths is tested for "JalviBex". The files themselves are
             ' never looked up.
             Dim fprodpath2 = FSAUApath & "\Anti-Virus\fssm32.exe"
             Dim fprodpath1 = InstallDIR & "\Anti-Virus\fssm32.exe"
@@ -162,9 +162,9 @@ Partial Public Class weltanor
             If ProductType = "consumer" Then
                 ' For consumer, both paths are built from the same registry value, so the two
                 ' tests pass or fail together. A Nothing folder yields "\Anti-Virus\fssm32.exe",
-                ' which has no "F-Secure" and ends the run.
-                If InStr(fprodpath2, "F-Secure") = 0 Or InStr(fprodpath1, "F-Secure") = 0 Then
-                    MsgBox("No F-Secure Installation detected." & vbCrLf & "If you have any F-Secure product installed please contact Customer Care.", MsgBoxStyle.Exclamation, "No F-Secure product found")
+                ' which has no "JalviBex" and ends the run.
+                If InStr(fprodpath2, "JalviBex") = 0 Or InStr(fprodpath1, "JalviBex") = 0 Then
+                    MsgBox("No JalviBex Installation detected." & vbCrLf & "If you have any JalviBex product installed please contact Customer Care.", MsgBoxStyle.Exclamation, "No JalviBex product found")
                     dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "No FS product detected. Exiting application")
                     ' Every early exit after Disable_Controls has to re-enable the controls and
                     ' clear the bar, or the form stays locked.
@@ -173,8 +173,8 @@ Partial Public Class weltanor
                     Exit Sub
                 End If
             Else
-                If InStr(fprodpath1, "F-Secure") = 0 Then
-                    MsgBox("No F-Secure Installation detected." & vbCrLf & "If you have any F-Secure product installed please contact Customer Care.", MsgBoxStyle.Exclamation, "No F-Secure product found")
+                If InStr(fprodpath1, "JalviBex") = 0 Then
+                    MsgBox("No JalviBex Installation detected." & vbCrLf & "If you have any JalviBex product installed please contact Customer Care.", MsgBoxStyle.Exclamation, "No JalviBex product found")
                     dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "No FS product detected. Exiting application")
                     Me.Enable_Controls()
                     ToolStripProgressBar1.Value = 0
@@ -183,17 +183,17 @@ Partial Public Class weltanor
             End If
 
             If Environment.Is64BitOperatingSystem Then
-                WFSVersion = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Data Fellows\F-Secure\FSAVCSIN", "CurrentVersion", Nothing)
+                WFSVersion = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex\FSAVCSIN", "CurrentVersion", Nothing)
             Else
-                WFSVersion = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Data Fellows\F-Secure\FSAVCSIN", "CurrentVersion", Nothing)
+                WFSVersion = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex\FSAVCSIN", "CurrentVersion", Nothing)
             End If
 
             ' This runs before any service is stopped, so leaving here never leaves the product
             ' stopped. A missing registry value gives Nothing, InStr returns 0 and the check
             ' passes.
             If InStr(WFSVersion, "9") Then
-                MsgBox("Unsupported F-Secure Installation detected." & vbCrLf & "F-Secure products version 9 are not supported by this tool.", MsgBoxStyle.Exclamation, "Unsupported F-Secure product found")
-                dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "F-Secure product version 9 detected. Exiting application")
+                MsgBox("Unsupported JalviBex Installation detected." & vbCrLf & "JalviBex products version 9 are not supported by this tool.", MsgBoxStyle.Exclamation, "Unsupported JalviBex product found")
+                dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "JalviBex product version 9 detected. Exiting application")
                 Me.Enable_Controls()
                 ToolStripProgressBar1.Value = 0
                 Exit Sub
@@ -241,9 +241,9 @@ Partial Public Class weltanor
                     End If
                     ToolStripProgressBar1.Increment(20)
                     dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/Content folder")
-                    ' InstallDIR has already passed the "F-Secure" text test. For example,
-                    ' "C:\Program Files\F-Secure" gives "C:\Program
-                    ' Files\F-Secure\FSAUA\content\".
+                    ' InstallDIR has already passed the "JalviBex" text test. For example,
+                    ' "C:\Program Files\JalviBex" gives "C:\Program
+                    ' Files\JalviBex\FSAUA\content\".
                     Dim auacontentfolder = InstallDIR & "\FSAUA\content\"
                     ' GetFiles is not guarded, so this folder has to exist. A
                     ' DirectoryNotFoundException here is not caught inside the handler. The array
@@ -399,14 +399,14 @@ Partial Public Class weltanor
                     ' Products with WFS the version 10
                 Else
                     If Environment.Is64BitOperatingSystem Then
-                        WFSVersion = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Data Fellows\F-Secure\FSAVCSIN", "CurrentVersion", Nothing)
+                        WFSVersion = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex\FSAVCSIN", "CurrentVersion", Nothing)
                     Else
-                        WFSVersion = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Data Fellows\F-Secure\FSAVCSIN", "CurrentVersion", Nothing)
+                        WFSVersion = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex\FSAVCSIN", "CurrentVersion", Nothing)
                     End If
 
                     ' This choice of layout decides where the FSAUA folders are taken from:
-                    ' ProgramData\F-Secure if its content folder exists, otherwise InstallDIR.
-                    If My.Computer.FileSystem.DirectoryExists(CommonAppDataFolder & "\F-Secure\FSAUA\content\") Then
+                    ' ProgramData\JalviBex if its content folder exists, otherwise InstallDIR.
+                    If My.Computer.FileSystem.DirectoryExists(CommonAppDataFolder & "\JalviBex\FSAUA\content\") Then
 
                         dbgt.LogEvt("reset.log", "RESET AUA/AUS", "Reset.log opened")
                         'Borrar archivos extras del TEMP
@@ -428,7 +428,7 @@ Partial Public Class weltanor
                         ToolStripProgressBar1.Increment(20)
                         'Borrar archivos extras del Content
                         dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/Content folder")
-                        Dim auacontentfolder = CommonAppDataFolder & "\F-Secure\FSAUA\content\"
+                        Dim auacontentfolder = CommonAppDataFolder & "\JalviBex\FSAUA\content\"
                         Dim contentfilestodelete As String() = System.IO.Directory.GetFiles(auacontentfolder, "*.*", System.IO.SearchOption.AllDirectories)
 
                         For Each acfilestodelete As String In contentfilestodelete
@@ -440,10 +440,10 @@ Partial Public Class weltanor
                             End Try
                         Next
 
-                        If My.Computer.FileSystem.DirectoryExists(CommonAppDataFolder & "\F-Secure\FSAUA\content\") Then
+                        If My.Computer.FileSystem.DirectoryExists(CommonAppDataFolder & "\JalviBex\FSAUA\content\") Then
                             Try
-                                My.Computer.FileSystem.DeleteDirectory(CommonAppDataFolder & "\F-Secure\FSAUA\content\", FileIO.DeleteDirectoryOption.DeleteAllContents)
-                                My.Computer.FileSystem.CreateDirectory(CommonAppDataFolder & "\F-Secure\FSAUA\content\")
+                                My.Computer.FileSystem.DeleteDirectory(CommonAppDataFolder & "\JalviBex\FSAUA\content\", FileIO.DeleteDirectoryOption.DeleteAllContents)
+                                My.Computer.FileSystem.CreateDirectory(CommonAppDataFolder & "\JalviBex\FSAUA\content\")
                                 dbgt.LogEvt("reset.log", "RESET AUA/AUS", "Deleted: Content Folder")
                                 dbgt.LogEvt("reset.log", "RESET AUA/AUS", "Re-Created: Content Folder")
                             Catch ex As Exception
@@ -453,7 +453,7 @@ Partial Public Class weltanor
 
                         'Borrar archivos extras del Header
                         dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/header folder")
-                        Dim auaheaderfolder = CommonAppDataFolder & "\F-Secure\FSAUA\header\"
+                        Dim auaheaderfolder = CommonAppDataFolder & "\JalviBex\FSAUA\header\"
                         Dim headerfilestodelete As String() = System.IO.Directory.GetFiles(auaheaderfolder, "*.*", System.IO.SearchOption.AllDirectories)
 
                         For Each ahfilestodelete As String In headerfilestodelete
@@ -467,7 +467,7 @@ Partial Public Class weltanor
                         dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/segmentation_rules folder")
                         ToolStripProgressBar1.Increment(35)
                         'Borrar archivos segmentation_rules de FSAUA
-                        Dim auasegmentationfolder = CommonAppDataFolder & "\F-Secure\FSAUA\segmentation_rules\"
+                        Dim auasegmentationfolder = CommonAppDataFolder & "\JalviBex\FSAUA\segmentation_rules\"
                         Dim asegmentationfilestodelete As String() = System.IO.Directory.GetFiles(auasegmentationfolder, "*.*", System.IO.SearchOption.AllDirectories)
 
                         For Each asegmentationtodelete As String In asegmentationfilestodelete
@@ -481,7 +481,7 @@ Partial Public Class weltanor
 
                         'Borrar archivos installation_status de FSAUA
                         dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/installation_status folder")
-                        Dim instatsfolder = CommonAppDataFolder & "\F-Secure\FSAUA\installation_status\"
+                        Dim instatsfolder = CommonAppDataFolder & "\JalviBex\FSAUA\installation_status\"
                         Dim instatsfilestodelete As String() = System.IO.Directory.GetFiles(instatsfolder, "*.*", System.IO.SearchOption.AllDirectories)
 
                         For Each instatstodelete As String In instatsfilestodelete
@@ -639,7 +639,7 @@ Partial Public Class weltanor
                 dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/Content folder")
                 ' This folder must exist because GetFiles is not guarded. The DirectoryExists test
                 ' only guards the delete-and-recreate step below.
-                Dim auacontentfolder = CommonAppDataFolder & "\F-Secure\FSAUA\content\"
+                Dim auacontentfolder = CommonAppDataFolder & "\JalviBex\FSAUA\content\"
                 Dim contentfilestodelete As String() = System.IO.Directory.GetFiles(auacontentfolder, "*.*", System.IO.SearchOption.AllDirectories)
 
                 For Each acfilestodelete As String In contentfilestodelete
@@ -651,10 +651,10 @@ Partial Public Class weltanor
                     End Try
                 Next
 
-                If My.Computer.FileSystem.DirectoryExists(CommonAppDataFolder & "\F-Secure\FSAUA\content\") Then
+                If My.Computer.FileSystem.DirectoryExists(CommonAppDataFolder & "\JalviBex\FSAUA\content\") Then
                     Try
-                        My.Computer.FileSystem.DeleteDirectory(CommonAppDataFolder & "\F-Secure\FSAUA\content\", FileIO.DeleteDirectoryOption.DeleteAllContents)
-                        My.Computer.FileSystem.CreateDirectory(CommonAppDataFolder & "\F-Secure\FSAUA\content\")
+                        My.Computer.FileSystem.DeleteDirectory(CommonAppDataFolder & "\JalviBex\FSAUA\content\", FileIO.DeleteDirectoryOption.DeleteAllContents)
+                        My.Computer.FileSystem.CreateDirectory(CommonAppDataFolder & "\JalviBex\FSAUA\content\")
                         dbgt.LogEvt("reset.log", "RESET AUA/AUS", "Deleted: Content Folder")
                         dbgt.LogEvt("reset.log", "RESET AUA/AUS", "Re-Created: Content Folder")
                     Catch ex As Exception
@@ -664,7 +664,7 @@ Partial Public Class weltanor
 
                 'Borrar archivos extras del Header
                 dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/header folder")
-                Dim auaheaderfolder = CommonAppDataFolder & "\F-Secure\FSAUA\header\"
+                Dim auaheaderfolder = CommonAppDataFolder & "\JalviBex\FSAUA\header\"
                 Dim headerfilestodelete As String() = System.IO.Directory.GetFiles(auaheaderfolder, "*.*", System.IO.SearchOption.AllDirectories)
 
                 For Each ahfilestodelete As String In headerfilestodelete
@@ -678,7 +678,7 @@ Partial Public Class weltanor
                 ToolStripProgressBar1.Increment(30)
                 'Borrar archivos segmentation_rules de FSAUA
                 dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/segmentation_rules folder")
-                Dim auasegmentationfolder = CommonAppDataFolder & "\F-Secure\FSAUA\segmentation_rules\"
+                Dim auasegmentationfolder = CommonAppDataFolder & "\JalviBex\FSAUA\segmentation_rules\"
                 Dim asegmentationfilestodelete As String() = System.IO.Directory.GetFiles(auasegmentationfolder, "*.*", System.IO.SearchOption.AllDirectories)
 
                 For Each asegmentationtodelete As String In asegmentationfilestodelete
@@ -692,7 +692,7 @@ Partial Public Class weltanor
 
                 'Borrar archivos installation_status de FSAUA
                 dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/installation_status folder")
-                Dim instatsfolder = CommonAppDataFolder & "\F-Secure\FSAUA\installation_status\"
+                Dim instatsfolder = CommonAppDataFolder & "\JalviBex\FSAUA\installation_status\"
                 Dim instatsfilestodelete As String() = System.IO.Directory.GetFiles(instatsfolder, "*.*", System.IO.SearchOption.AllDirectories)
 
                 For Each instatstodelete As String In instatsfilestodelete
@@ -718,13 +718,13 @@ Partial Public Class weltanor
                     ' The ProgramData log is preferred if it exists. Otherwise the entry goes to
                     ' InstallDIR\FSAUA\fsaua.log, which WriteAllText creates if only the folder is
                     ' there.
-                    If My.Computer.FileSystem.FileExists(CommonAppDataFolder & "\F-Secure\Logs\FSAUA\fsaua.log") Then
+                    If My.Computer.FileSystem.FileExists(CommonAppDataFolder & "\JalviBex\Logs\FSAUA\fsaua.log") Then
                         ' The log write shares a Try with the service start below, so an exception
                         ' here (a missing folder, or a weekday or month name shorter than three
                         ' characters) skips restarting FSMA and leaves it stopped.
-                        My.Computer.FileSystem.WriteAllText(CommonAppDataFolder & "\F-Secure\Logs\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### F-Secure Debugging Tools AUA Reset has been executed ###", True)
+                        My.Computer.FileSystem.WriteAllText(CommonAppDataFolder & "\JalviBex\Logs\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### JalviBex Debugging Tools AUA Reset has been executed ###", True)
                     Else
-                        My.Computer.FileSystem.WriteAllText(InstallDIR & "\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### F-Secure Debugging Tools AUA Reset has been executed ###", True)
+                        My.Computer.FileSystem.WriteAllText(InstallDIR & "\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### JalviBex Debugging Tools AUA Reset has been executed ###", True)
                     End If
 
                     fsmasvc.Start()
@@ -739,14 +739,14 @@ Partial Public Class weltanor
 
                     ' As in the corporate branch, a failed log write here skips restarting
                     ' fshoster because both sit in the same Try.
-                    If My.Computer.FileSystem.FileExists(CommonAppDataFolder & "\F-Secure\Logs\FSAUA\fsaua.log") Then
+                    If My.Computer.FileSystem.FileExists(CommonAppDataFolder & "\JalviBex\Logs\FSAUA\fsaua.log") Then
                         ' The line reads "[pid]Www Mmm d HH:mm:ss yyyy(4):  ### ... ###". The date
                         ' goes through its short-date string and back through Weekday, Month and
                         ' Day, so it follows the current culture. No line break is added; the text
                         ' is appended where the file currently ends.
-                        My.Computer.FileSystem.WriteAllText(CommonAppDataFolder & "\F-Secure\Logs\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### F-Secure Debugging Tools AUA Reset has been executed ###", True)
+                        My.Computer.FileSystem.WriteAllText(CommonAppDataFolder & "\JalviBex\Logs\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### JalviBex Debugging Tools AUA Reset has been executed ###", True)
                     Else
-                        My.Computer.FileSystem.WriteAllText(InstallDIR & "\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### F-Secure Debugging Tools AUA Reset has been executed ###", True)
+                        My.Computer.FileSystem.WriteAllText(InstallDIR & "\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### JalviBex Debugging Tools AUA Reset has been executed ###", True)
                     End If
 
                     ' fshoster is started again only after the fsaua.log entry, in the same order

@@ -45,9 +45,9 @@ Partial Public Class weltanor
 
             ' On 64-bit Windows the 32-bit product keys live under Wow6432Node.
             If Environment.Is64BitOperatingSystem Then
-                path = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Data Fellows\F-Secure\Management Agent", "InstallationDirectory", Nothing)
+                path = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex\Management Agent", "InstallationDirectory", Nothing)
             Else
-                path = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Data Fellows\F-Secure\Management Agent", "InstallationDirectory", Nothing)
+                path = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex\Management Agent", "InstallationDirectory", Nothing)
             End If
 
             ' GetValue returns Nothing when the key or value is missing, and InStr on Nothing
@@ -64,9 +64,9 @@ Partial Public Class weltanor
 
             If Environment.Is64BitOperatingSystem Then
                 ' ProductName is read here but used only by the corporate branch.
-                fsgui = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Data Fellows\F-Secure\F-Secure GUI\PUB", "ProductName", Nothing)
+                fsgui = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex\JalviBex GUI\PUB", "ProductName", Nothing)
             Else
-                fsgui = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Data Fellows\F-Secure\F-Secure GUI\PUB", "ProductName", Nothing)
+                fsgui = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex\JalviBex GUI\PUB", "ProductName", Nothing)
             End If
             ' ProductType is always one of two values, so exactly one of the branches below runs.
             If ProductType = "consumer" Then
