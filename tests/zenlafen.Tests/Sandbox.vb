@@ -1,0 +1,102 @@
+''' <summary>
+''' One test's world: a fresh start folder (current directory and __CD__), an emptied registry
+''' (MONO_REGISTRY_PATH points at a folder of the test run), and weltanor shown as the program
+''' shows it, with message boxes answered by a timer.
+''' </summary>
+Public Class Sandbox
+    Implements IDisposable
+
+    Public Const Dbg As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\FSDBGTools\dbg"
+    Public ReadOnly Start As String = Path.Combine(Path.GetTempPath(), "zenlafen-" & Guid.NewGuid().ToString("N"))
+    Public ReadOnly Messages As New List(Of String)
+    Public Answer As String = "OK"
+    Public Form As zenlafen.weltanor
+    Public Root As String
+    Private ReadOnly Clicker As New Timer With {.Interval = 50}
+
+    Public Sub New(Optional edition As String = Nothing, Optional dbgbins As Boolean = True)
+        For Each key In {"SOFTWARE\Wow6432Node", "SYSTEM\CurrentControlSet\Services"}
+            Registry.LocalMachine.DeleteSubKeyTree(key, False)
+        Next
+        Dim programData = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "JalviBex")
+        If Directory.Exists(programData) Then Directory.Delete(programData, True)
+        Directory.CreateDirectory(Start)
+        Environment.CurrentDirectory = Start
+        Environment.SetEnvironmentVariable("__CD__", Start & Path.DirectorySeparatorChar)
+        If edition IsNot Nothing Then Root = ProductStub.Product.Lay(edition, Start)
+        If dbgbins Then CopyTree(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "dbgbins"), Path.Combine(Start, "dbgbins"))
+        AddHandler Clicker.Tick, AddressOf AnswerBoxes
+        Clicker.Start()
+    End Sub
+
+    Public Function Show() As zenlafen.weltanor
+        Form = New zenlafen.weltanor()
+        Form.Show()
+        Application.DoEvents()
+        Return Form
+    End Function
+
+    ''' <summary>A control or menu item of the form, by its designer name.</summary>
+    Public Function Item(name As String) As Object
+        Return Form.GetType().GetProperty(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Form)
+    End Function
+
+    Public Sub Tick(ParamArray names As String())
+        For Each name In names
+            Item(name).Checked = True
+        Next
+    End Sub
+
+    Public Sub Click(name As String, Optional answer As String = "OK")
+        Me.Answer = answer
+        Messages.Clear()
+        Item(name).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    Private Sub AnswerBoxes(sender As Object, e As EventArgs)
+        For Each box As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            Dim kind = box.GetType()
+            If kind.Name <> "MessageBoxForm" Then Continue For
+            Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            Messages.Add(kind.GetField("msgbox_text", flags).GetValue(box))
+            Dim buttons As Button() = kind.GetField("buttons", flags).GetValue(box)
+            Dim pick = buttons.Where(Function(b) b IsNot Nothing).ToList()
+            Dim wanted = pick.FirstOrDefault(Function(b) b.Text.Replace("&", "") = Answer)
+            If wanted Is Nothing Then wanted = pick.First()
+            wanted.PerformClick()
+        Next
+    End Sub
+
+    Public Function Flag(name As String) As String
+        Return Registry.GetValue(Dbg, name, Nothing)
+    End Function
+
+    Public Shared Function ServiceStatus(name As String) As String
+        Return Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\" & name, "Status", Nothing)
+    End Function
+
+    Public Function Log() As String
+        Return If(File.Exists(Path.Combine(Start, "Logfile.log")), File.ReadAllText(Path.Combine(Start, "Logfile.log")), "")
+    End Function
+
+    ''' <summary>The text of a file under the product root, given with / separators.</summary>
+    Public Function Text(relative As String) As String
+        Return File.ReadAllText(Path.Combine(Root, relative)).Trim()
+    End Function
+
+    Public Shared Sub CopyTree(source As String, target As String)
+        For Each file In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            Dim destination = Path.Combine(target, file.Substring(source.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(destination))
+            IO.File.Copy(file, destination, True)
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Clicker.Stop()
+        Clicker.Dispose()
+        If Form IsNot Nothing Then Form.Dispose()
+        Environment.CurrentDirectory = Path.GetTempPath()
+    End Sub
+End Class
