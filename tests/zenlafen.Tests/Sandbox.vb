@@ -76,6 +76,11 @@ Public Class Sandbox
         Return Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\" & name, "Status", Nothing)
     End Function
 
+    ''' <summary>A log line's text after its time stamp, as dbgtool writes it.</summary>
+    Public Shared Function Entry(feature As String, message As String) As String
+        Return "(4):  " & feature.PadRight(40) & " - " & message
+    End Function
+
     Public Function Log() As String
         Return If(File.Exists(Path.Combine(Start, "Logfile.log")), File.ReadAllText(Path.Combine(Start, "Logfile.log")), "")
     End Function
