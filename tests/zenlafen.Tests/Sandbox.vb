@@ -10,6 +10,8 @@ Public Class Sandbox
     Public ReadOnly Start As String = Path.Combine(Path.GetTempPath(), "zenlafen-" & Guid.NewGuid().ToString("N"))
     Public ReadOnly Messages As New List(Of String)
     Public Answer As String = "OK"
+    ''' <summary>The file a file dialog is answered with.</summary>
+    Public FileToOpen As String
     Public Form As zenlafen.weltanor
     Public Root As String
     Private ReadOnly Clicker As New Timer With {.Interval = 50}
@@ -55,10 +57,22 @@ Public Class Sandbox
     End Sub
 
     Private Sub AnswerBoxes(sender As Object, e As EventArgs)
+        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         For Each box As Form In Application.OpenForms.Cast(Of Form)().ToList()
             Dim kind = box.GetType()
-            If kind.Name <> "MessageBoxForm" Then Continue For
-            Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            If box Is Me.Form OrElse Not box.Visible Then Continue For
+            If kind.Name = "DialogForm" Then
+                Dim owner = kind.GetFields(flags).Select(Function(f) f.GetValue(box)).OfType(Of FileDialog)().First()
+                GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(owner).Text = FileToOpen
+                GetType(FileDialog).GetField("openSaveButton", flags).GetValue(owner).PerformClick()
+                Continue For
+            End If
+            If kind.Name <> "MessageBoxForm" Then
+                ' Another form of the program, such as the About box: note its labels, then accept.
+                Messages.AddRange(box.Controls.OfType(Of Label)().Select(Function(l) l.Text))
+                box.AcceptButton.PerformClick()
+                Continue For
+            End If
             Messages.Add(kind.GetField("msgbox_text", flags).GetValue(box))
             Dim buttons As Button() = kind.GetField("buttons", flags).GetValue(box)
             Dim pick = buttons.Where(Function(b) b IsNot Nothing).ToList()
