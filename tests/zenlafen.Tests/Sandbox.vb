@@ -16,12 +16,13 @@ Public Class Sandbox
     Public Root As String
     Private ReadOnly Clicker As New Timer With {.Interval = 50}
 
+    Private Shared ReadOnly ProgramData As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "JalviBex")
+
     Public Sub New(Optional edition As String = Nothing, Optional dbgbins As Boolean = True)
         For Each key In {"SOFTWARE\Wow6432Node", "SYSTEM\CurrentControlSet\Services"}
             Registry.LocalMachine.DeleteSubKeyTree(key, False)
         Next
-        Dim programData = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "JalviBex")
-        If Directory.Exists(programData) Then Directory.Delete(programData, True)
+        If Directory.Exists(ProgramData) Then Directory.Delete(ProgramData, True)
         Directory.CreateDirectory(Start)
         Environment.CurrentDirectory = Start
         Environment.SetEnvironmentVariable("__CD__", Start & Path.DirectorySeparatorChar)
@@ -117,5 +118,7 @@ Public Class Sandbox
         Clicker.Dispose()
         If Form IsNot Nothing Then Form.Dispose()
         Environment.CurrentDirectory = Path.GetTempPath()
+        Directory.Delete(Start, True)
+        If Directory.Exists(ProgramData) Then Directory.Delete(ProgramData, True)
     End Sub
 End Class
