@@ -15,6 +15,7 @@ Public Class Sandbox
     Public Form As zenlafen.weltanor
     Public Root As String
     Private ReadOnly Clicker As New Timer With {.Interval = 50}
+    Private ReadOnly Answered As New HashSet(Of Form)
 
     Private Shared ReadOnly ProgramData As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "JalviBex")
 
@@ -23,6 +24,9 @@ Public Class Sandbox
             Registry.LocalMachine.DeleteSubKeyTree(key, False)
         Next
         If Directory.Exists(ProgramData) Then Directory.Delete(ProgramData, True)
+        ' Mono's file dialog can open only in an existing folder: the program's C:\ is none here,
+        ' and the desktop folder is where it goes instead.
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory))
         Directory.CreateDirectory(Start)
         Environment.CurrentDirectory = Start
         Environment.SetEnvironmentVariable("__CD__", Start & Path.DirectorySeparatorChar)
@@ -57,29 +61,27 @@ Public Class Sandbox
         Application.DoEvents()
     End Sub
 
+    ' Each answer is clicked after the tick returns, so that a box the click opens is answered too.
     Private Sub AnswerBoxes(sender As Object, e As EventArgs)
         Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        For Each box As Form In Application.OpenForms.Cast(Of Form)().ToList()
+        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot Me.Form AndAlso f.Visible).ToList()
+            If Not Answered.Add(box) Then Continue For
             Dim kind = box.GetType()
-            If box Is Me.Form OrElse Not box.Visible Then Continue For
+            Dim button As Button
             If kind.Name = "DialogForm" Then
                 Dim owner = kind.GetFields(flags).Select(Function(f) f.GetValue(box)).OfType(Of FileDialog)().First()
                 GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(owner).Text = FileToOpen
-                GetType(FileDialog).GetField("openSaveButton", flags).GetValue(owner).PerformClick()
-                Continue For
-            End If
-            If kind.Name <> "MessageBoxForm" Then
+                button = GetType(FileDialog).GetField("openSaveButton", flags).GetValue(owner)
+            ElseIf kind.Name = "MessageBoxForm" Then
+                Messages.Add(kind.GetField("msgbox_text", flags).GetValue(box))
+                Dim buttons = CType(kind.GetField("buttons", flags).GetValue(box), Button()).Where(Function(b) b IsNot Nothing).ToList()
+                button = If(buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = Answer), buttons.First())
+            Else
                 ' Another form of the program, such as the About box: note its labels, then accept.
                 Messages.AddRange(box.Controls.OfType(Of Label)().Select(Function(l) l.Text))
-                box.AcceptButton.PerformClick()
-                Continue For
+                button = box.AcceptButton
             End If
-            Messages.Add(kind.GetField("msgbox_text", flags).GetValue(box))
-            Dim buttons As Button() = kind.GetField("buttons", flags).GetValue(box)
-            Dim pick = buttons.Where(Function(b) b IsNot Nothing).ToList()
-            Dim wanted = pick.FirstOrDefault(Function(b) b.Text.Replace("&", "") = Answer)
-            If wanted Is Nothing Then wanted = pick.First()
-            wanted.PerformClick()
+            box.BeginInvoke(New MethodInvoker(AddressOf button.PerformClick))
         Next
     End Sub
 
