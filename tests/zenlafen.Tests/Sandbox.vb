@@ -36,12 +36,11 @@ Public Class Sandbox
         Clicker.Start()
     End Sub
 
-    Public Function Show() As zenlafen.weltanor
+    Public Sub Show()
         Form = New zenlafen.weltanor()
         Form.Show()
         Application.DoEvents()
-        Return Form
-    End Function
+    End Sub
 
     ''' <summary>A control or menu item of the form, by its designer name.</summary>
     Public Function Item(name As String) As Object
