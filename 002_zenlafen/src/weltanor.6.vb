@@ -189,9 +189,9 @@ Partial Public Class weltanor
             End If
 
             ' This runs before any service is stopped, so leaving here never leaves the product
-            ' stopped. A missing registry value gives Nothing, InStr returns 0 and the check
-            ' passes.
-            If InStr(WFSVersion, "9") Then
+            ' stopped. Only the major version counts: a missing registry value gives Nothing, Val
+            ' returns 0 and the check passes.
+            If Int(Val(WFSVersion)) = 9 Then
                 MsgBox("Unsupported JalviBex Installation detected." & vbCrLf & "JalviBex products version 9 are not supported by this tool.", MsgBoxStyle.Exclamation, "Unsupported JalviBex product found")
                 dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "JalviBex product version 9 detected. Exiting application")
                 Me.Enable_Controls()
@@ -201,29 +201,34 @@ Partial Public Class weltanor
 
 
             ' Only one service is stopped, chosen by ProductType. It stays stopped through every
-            ' deletion below and is started again only after the fsaua.log entry. The call is
-            ' outside any Try, so the service has to exist and accept a stop request.
-            If ProductType = "corporate" Then
-                fsmasvc.Stop()
-                ' WaitForStatus has no timeout here, so the form blocks on the UI thread until the
-                ' service reports Stopped.
-                fsmasvc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped)
-                dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Service stopped: FSMA")
-            ElseIf ProductType = "consumer" Then
-                fshostersvc.Stop()
-                fshostersvc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped)
-                dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Service stopped: fshoster")
-            End If
+            ' deletion below and is started again only after the fsaua.log entry. A service that
+            ' is already stopped or not installed can't be stopped: that is logged and the reset
+            ' goes on.
+            Try
+                If ProductType = "corporate" Then
+                    fsmasvc.Stop()
+                    ' WaitForStatus has no timeout here, so the form blocks on the UI thread until
+                    ' the service reports Stopped.
+                    fsmasvc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped)
+                    dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Service stopped: FSMA")
+                ElseIf ProductType = "consumer" Then
+                    fshostersvc.Stop()
+                    fshostersvc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped)
+                    dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Service stopped: fshoster")
+                End If
+            Catch ex As Exception
+                dbgt.LogEx("Logfile.log", "RESET AUA/AUS", ex)
+            End Try
 
             ToolStripProgressBar1.Increment(9)
             If ProductType = "corporate" Then
-                If InStr(osver, "20") = -1 Then
+                If InStr(osver, "20") = 0 Then
 
                     dbgt.LogEvt("reset.log", "RESET AUA/AUS", "Reset.log opened at (UTC) " & (Now.ToUniversalTime))
                     'Borrar archivos extras del TEMP
                     dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from Temp folder")
-                    ' Only the temp folder is checked before GetFiles. A missing fsaua.tmp simply
-                    ' skips this pass.
+                    ' A missing fsaua.tmp simply skips this pass, as a missing folder does in each
+                    ' pass below.
                     If My.Computer.FileSystem.DirectoryExists(delAuaTempFiles) Then
 
                         Dim uauaTempfilestodelete As String() = System.IO.Directory.GetFiles(delAuaTempFiles, "*.*", System.IO.SearchOption.AllDirectories)
@@ -245,10 +250,9 @@ Partial Public Class weltanor
                     ' "C:\Program Files\JalviBex" gives "C:\Program
                     ' Files\JalviBex\FSAUA\content\".
                     Dim auacontentfolder = InstallDIR & "\FSAUA\content\"
-                    ' GetFiles is not guarded, so this folder has to exist. A
-                    ' DirectoryNotFoundException here is not caught inside the handler. The array
-                    ' is a snapshot taken before any deletion.
-                    Dim contentfilestodelete As String() = System.IO.Directory.GetFiles(auacontentfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                    ' A missing folder gives no files. The array is a snapshot taken before any
+                    ' deletion.
+                    Dim contentfilestodelete As String() = If(Directory.Exists(auacontentfolder), System.IO.Directory.GetFiles(auacontentfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                     For Each acfilestodelete As String In contentfilestodelete
                         Try
@@ -279,7 +283,7 @@ Partial Public Class weltanor
                     'Borrar archivos extras del Header
                     dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/header folder")
                     Dim auaheaderfolder = InstallDIR & "\FSAUA\header\"
-                    Dim headerfilestodelete As String() = System.IO.Directory.GetFiles(auaheaderfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                    Dim headerfilestodelete As String() = If(Directory.Exists(auaheaderfolder), System.IO.Directory.GetFiles(auaheaderfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                     For Each ahfilestodelete As String In headerfilestodelete
                         Try
@@ -307,7 +311,7 @@ Partial Public Class weltanor
                     Dim auasegmentationfolder = InstallDIR & "\FSAUA\segmentation_rules\"
                     ' The segmentation_rules and installation_status folders are emptied file by
                     ' file only. Their subfolders are kept.
-                    Dim asegmentationfilestodelete As String() = System.IO.Directory.GetFiles(auasegmentationfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                    Dim asegmentationfilestodelete As String() = If(Directory.Exists(auasegmentationfolder), System.IO.Directory.GetFiles(auasegmentationfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                     For Each asegmentationtodelete As String In asegmentationfilestodelete
                         Try
@@ -321,7 +325,7 @@ Partial Public Class weltanor
                     'Borrar archivos installation_status de FSAUA
                     dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/installation_status folder")
                     Dim instatsfolder = InstallDIR & "\FSAUA\installation_status\"
-                    Dim instatsfilestodelete As String() = System.IO.Directory.GetFiles(instatsfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                    Dim instatsfilestodelete As String() = If(Directory.Exists(instatsfolder), System.IO.Directory.GetFiles(instatsfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                     For Each instatstodelete As String In instatsfilestodelete
                         Try
@@ -335,7 +339,7 @@ Partial Public Class weltanor
                     'Borrar archivos de Common/Spool
                     dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from Common/Spool folder")
                     Dim spoolfolder = InstallDIR & "\Common\Spool\"
-                    Dim spoolfilestodelete As String() = System.IO.Directory.GetFiles(spoolfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                    Dim spoolfilestodelete As String() = If(Directory.Exists(spoolfolder), System.IO.Directory.GetFiles(spoolfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                     For Each spoolfiletodelete As String In spoolfilestodelete
                         Try
@@ -353,7 +357,7 @@ Partial Public Class weltanor
                         ' Only the db folder is emptied and recreated. Two single files are then
                         ' removed from misc, which is otherwise left as it is.
                         Dim datadbfolder = InstallDIR & "\FSAUS.PM\Data\db\"
-                        Dim datadbfilestodelete As String() = System.IO.Directory.GetFiles(datadbfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                        Dim datadbfilestodelete As String() = If(Directory.Exists(datadbfolder), System.IO.Directory.GetFiles(datadbfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                         For Each datadbtodelete As String In datadbfilestodelete
                             Try
@@ -429,7 +433,7 @@ Partial Public Class weltanor
                         'Borrar archivos extras del Content
                         dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/Content folder")
                         Dim auacontentfolder = CommonAppDataFolder & "\JalviBex\FSAUA\content\"
-                        Dim contentfilestodelete As String() = System.IO.Directory.GetFiles(auacontentfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                        Dim contentfilestodelete As String() = If(Directory.Exists(auacontentfolder), System.IO.Directory.GetFiles(auacontentfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                         For Each acfilestodelete As String In contentfilestodelete
                             Try
@@ -454,7 +458,7 @@ Partial Public Class weltanor
                         'Borrar archivos extras del Header
                         dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/header folder")
                         Dim auaheaderfolder = CommonAppDataFolder & "\JalviBex\FSAUA\header\"
-                        Dim headerfilestodelete As String() = System.IO.Directory.GetFiles(auaheaderfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                        Dim headerfilestodelete As String() = If(Directory.Exists(auaheaderfolder), System.IO.Directory.GetFiles(auaheaderfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                         For Each ahfilestodelete As String In headerfilestodelete
                             Try
@@ -468,7 +472,7 @@ Partial Public Class weltanor
                         ToolStripProgressBar1.Increment(35)
                         'Borrar archivos segmentation_rules de FSAUA
                         Dim auasegmentationfolder = CommonAppDataFolder & "\JalviBex\FSAUA\segmentation_rules\"
-                        Dim asegmentationfilestodelete As String() = System.IO.Directory.GetFiles(auasegmentationfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                        Dim asegmentationfilestodelete As String() = If(Directory.Exists(auasegmentationfolder), System.IO.Directory.GetFiles(auasegmentationfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                         For Each asegmentationtodelete As String In asegmentationfilestodelete
                             Try
@@ -482,7 +486,7 @@ Partial Public Class weltanor
                         'Borrar archivos installation_status de FSAUA
                         dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/installation_status folder")
                         Dim instatsfolder = CommonAppDataFolder & "\JalviBex\FSAUA\installation_status\"
-                        Dim instatsfilestodelete As String() = System.IO.Directory.GetFiles(instatsfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                        Dim instatsfilestodelete As String() = If(Directory.Exists(instatsfolder), System.IO.Directory.GetFiles(instatsfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                         For Each instatstodelete As String In instatsfilestodelete
                             Try
@@ -498,7 +502,7 @@ Partial Public Class weltanor
                         ' The spool folder is taken from InstallDIR even when the FSAUA folders
                         ' come from ProgramData.
                         Dim spoolfolder = InstallDIR & "\Common\Spool\"
-                        Dim spoolfilestodelete As String() = System.IO.Directory.GetFiles(spoolfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                        Dim spoolfilestodelete As String() = If(Directory.Exists(spoolfolder), System.IO.Directory.GetFiles(spoolfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                         For Each spoolfiletodelete As String In spoolfilestodelete
                             Try
@@ -530,9 +534,8 @@ Partial Public Class weltanor
                         'Borrar archivos extras del Content
                         dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/Content folder")
                         Dim auacontentfolder = InstallDIR & "\FSAUA\content\"
-                        ' The layout without ProgramData uses InstallDIR for every folder, and
-                        ' each of them must exist for GetFiles.
-                        Dim contentfilestodelete As String() = System.IO.Directory.GetFiles(auacontentfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                        ' The layout without ProgramData uses InstallDIR for every folder.
+                        Dim contentfilestodelete As String() = If(Directory.Exists(auacontentfolder), System.IO.Directory.GetFiles(auacontentfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                         For Each acfilestodelete As String In contentfilestodelete
                             Try
@@ -557,7 +560,7 @@ Partial Public Class weltanor
                         'Borrar archivos extras del Header
                         dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/header folder")
                         Dim auaheaderfolder = InstallDIR & "\FSAUA\header\"
-                        Dim headerfilestodelete As String() = System.IO.Directory.GetFiles(auaheaderfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                        Dim headerfilestodelete As String() = If(Directory.Exists(auaheaderfolder), System.IO.Directory.GetFiles(auaheaderfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                         For Each ahfilestodelete As String In headerfilestodelete
                             Try
@@ -572,7 +575,7 @@ Partial Public Class weltanor
                         ToolStripProgressBar1.Increment(35)
                         dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/segmentation_rules folder")
                         Dim auasegmentationfolder = InstallDIR & "\FSAUA\segmentation_rules\"
-                        Dim asegmentationfilestodelete As String() = System.IO.Directory.GetFiles(auasegmentationfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                        Dim asegmentationfilestodelete As String() = If(Directory.Exists(auasegmentationfolder), System.IO.Directory.GetFiles(auasegmentationfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                         For Each asegmentationtodelete As String In asegmentationfilestodelete
                             Try
@@ -586,7 +589,7 @@ Partial Public Class weltanor
                         'Borrar archivos installation_status de FSAUA
                         dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/installation_status folder")
                         Dim instatsfolder = InstallDIR & "\FSAUA\installation_status\"
-                        Dim instatsfilestodelete As String() = System.IO.Directory.GetFiles(instatsfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                        Dim instatsfilestodelete As String() = If(Directory.Exists(instatsfolder), System.IO.Directory.GetFiles(instatsfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                         For Each instatstodelete As String In instatsfilestodelete
                             Try
@@ -600,7 +603,7 @@ Partial Public Class weltanor
                         ToolStripProgressBar1.Increment(40)
                         'Borrar archivos de Common/Spool
                         Dim spoolfolder = InstallDIR & "\Common\Spool\"
-                        Dim spoolfilestodelete As String() = System.IO.Directory.GetFiles(spoolfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                        Dim spoolfilestodelete As String() = If(Directory.Exists(spoolfolder), System.IO.Directory.GetFiles(spoolfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                         For Each spoolfiletodelete As String In spoolfilestodelete
                             Try
@@ -637,10 +640,10 @@ Partial Public Class weltanor
                 ToolStripProgressBar1.Increment(20)
                 'Borrar archivos extras del Content
                 dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/Content folder")
-                ' This folder must exist because GetFiles is not guarded. The DirectoryExists test
-                ' only guards the delete-and-recreate step below.
+                ' A missing folder gives no files. The DirectoryExists test below guards the
+                ' delete-and-recreate step.
                 Dim auacontentfolder = CommonAppDataFolder & "\JalviBex\FSAUA\content\"
-                Dim contentfilestodelete As String() = System.IO.Directory.GetFiles(auacontentfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                Dim contentfilestodelete As String() = If(Directory.Exists(auacontentfolder), System.IO.Directory.GetFiles(auacontentfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                 For Each acfilestodelete As String In contentfilestodelete
                     Try
@@ -665,7 +668,7 @@ Partial Public Class weltanor
                 'Borrar archivos extras del Header
                 dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/header folder")
                 Dim auaheaderfolder = CommonAppDataFolder & "\JalviBex\FSAUA\header\"
-                Dim headerfilestodelete As String() = System.IO.Directory.GetFiles(auaheaderfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                Dim headerfilestodelete As String() = If(Directory.Exists(auaheaderfolder), System.IO.Directory.GetFiles(auaheaderfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                 For Each ahfilestodelete As String In headerfilestodelete
                     Try
@@ -679,7 +682,7 @@ Partial Public Class weltanor
                 'Borrar archivos segmentation_rules de FSAUA
                 dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/segmentation_rules folder")
                 Dim auasegmentationfolder = CommonAppDataFolder & "\JalviBex\FSAUA\segmentation_rules\"
-                Dim asegmentationfilestodelete As String() = System.IO.Directory.GetFiles(auasegmentationfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                Dim asegmentationfilestodelete As String() = If(Directory.Exists(auasegmentationfolder), System.IO.Directory.GetFiles(auasegmentationfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                 For Each asegmentationtodelete As String In asegmentationfilestodelete
                     Try
@@ -693,7 +696,7 @@ Partial Public Class weltanor
                 'Borrar archivos installation_status de FSAUA
                 dbgt.LogEvt("Logfile.log", "RESET AUA/AUS ", "Start deleting files from FSAUA/installation_status folder")
                 Dim instatsfolder = CommonAppDataFolder & "\JalviBex\FSAUA\installation_status\"
-                Dim instatsfilestodelete As String() = System.IO.Directory.GetFiles(instatsfolder, "*.*", System.IO.SearchOption.AllDirectories)
+                Dim instatsfilestodelete As String() = If(Directory.Exists(instatsfolder), System.IO.Directory.GetFiles(instatsfolder, "*.*", System.IO.SearchOption.AllDirectories), New String() {})
 
                 For Each instatstodelete As String In instatsfilestodelete
                     Try
@@ -717,15 +720,16 @@ Partial Public Class weltanor
 
                     ' The ProgramData log is preferred if it exists. Otherwise the entry goes to
                     ' InstallDIR\FSAUA\fsaua.log, which WriteAllText creates if only the folder is
-                    ' there.
-                    If My.Computer.FileSystem.FileExists(CommonAppDataFolder & "\JalviBex\Logs\FSAUA\fsaua.log") Then
-                        ' The log write shares a Try with the service start below, so an exception
-                        ' here (a missing folder, or a weekday or month name shorter than three
-                        ' characters) skips restarting FSMA and leaves it stopped.
-                        My.Computer.FileSystem.WriteAllText(CommonAppDataFolder & "\JalviBex\Logs\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### JalviBex Debugging Tools AUA Reset has been executed ###", True)
-                    Else
-                        My.Computer.FileSystem.WriteAllText(InstallDIR & "\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### JalviBex Debugging Tools AUA Reset has been executed ###", True)
-                    End If
+                    ' there. A failed write is logged and FSMA is still started again.
+                    Try
+                        If My.Computer.FileSystem.FileExists(CommonAppDataFolder & "\JalviBex\Logs\FSAUA\fsaua.log") Then
+                            My.Computer.FileSystem.WriteAllText(CommonAppDataFolder & "\JalviBex\Logs\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString), False, FirstDayOfWeek.Sunday)).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### JalviBex Debugging Tools AUA Reset has been executed ###", True)
+                        Else
+                            My.Computer.FileSystem.WriteAllText(InstallDIR & "\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString), False, FirstDayOfWeek.Sunday)).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### JalviBex Debugging Tools AUA Reset has been executed ###", True)
+                        End If
+                    Catch ex As Exception
+                        dbgt.LogEx("Logfile.log", "RESET AUA/AUS", ex)
+                    End Try
 
                     fsmasvc.Start()
                     ToolStripProgressBar1.Increment(70)
@@ -737,17 +741,21 @@ Partial Public Class weltanor
 
                 ElseIf ProductType = "consumer" Then
 
-                    ' As in the corporate branch, a failed log write here skips restarting
-                    ' fshoster because both sit in the same Try.
-                    If My.Computer.FileSystem.FileExists(CommonAppDataFolder & "\JalviBex\Logs\FSAUA\fsaua.log") Then
-                        ' The line reads "[pid]Www Mmm d HH:mm:ss yyyy(4):  ### ... ###". The date
-                        ' goes through its short-date string and back through Weekday, Month and
-                        ' Day, so it follows the current culture. No line break is added; the text
-                        ' is appended where the file currently ends.
-                        My.Computer.FileSystem.WriteAllText(CommonAppDataFolder & "\JalviBex\Logs\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### JalviBex Debugging Tools AUA Reset has been executed ###", True)
-                    Else
-                        My.Computer.FileSystem.WriteAllText(InstallDIR & "\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### JalviBex Debugging Tools AUA Reset has been executed ###", True)
-                    End If
+                    ' As in the corporate branch, a failed log write here is logged and fshoster
+                    ' is still started again.
+                    Try
+                        If My.Computer.FileSystem.FileExists(CommonAppDataFolder & "\JalviBex\Logs\FSAUA\fsaua.log") Then
+                            ' The line reads "[pid]Www Mmm d HH:mm:ss yyyy(4):  ### ... ###". The date
+                            ' goes through its short-date string and back through Weekday, Month and
+                            ' Day, so it follows the current culture. No line break is added; the text
+                            ' is appended where the file currently ends.
+                            My.Computer.FileSystem.WriteAllText(CommonAppDataFolder & "\JalviBex\Logs\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString), False, FirstDayOfWeek.Sunday)).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### JalviBex Debugging Tools AUA Reset has been executed ###", True)
+                        Else
+                            My.Computer.FileSystem.WriteAllText(InstallDIR & "\FSAUA\fsaua.log", "[" & Fprocessid.PadLeft(5, tchar) & "]" & (WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString), False, FirstDayOfWeek.Sunday)).Substring(0, 3) & " " & (MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString))).Substring(0, 3) & " " & DateAndTime.Day(My.Computer.Clock.LocalTime.Date.ToShortDateString) & " " & (uLogTime) & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  ### JalviBex Debugging Tools AUA Reset has been executed ###", True)
+                        End If
+                    Catch ex As Exception
+                        dbgt.LogEx("Logfile.log", "RESET AUA/AUS", ex)
+                    End Try
 
                     ' fshoster is started again only after the fsaua.log entry, in the same order
                     ' as FSMA in the corporate branch.

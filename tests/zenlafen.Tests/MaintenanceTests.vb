@@ -40,12 +40,15 @@ Public Class MaintenanceTests
     End Sub
 
     <Fact>
-    Public Sub ResetOnCorporateEmptiesCachesAndRestartsFsma()
+    Public Sub ResetOnCorporateWorkstationEmptiesInstallFoldersAndRestartsFsma()
         Using box As New Sandbox("corporate")
             box.Show()
             box.Click("ResetAUA", "Yes")
             Assert.Equal("Do you really want to reset AUA / AUS?", box.Messages.Single())
-            Assert.Empty(Directory.GetFiles(Path.Combine(Cache, "FSAUA"), "*", SearchOption.AllDirectories))
+            ' The OS name here has no "20" (no Windows Server): the install folder's layout is cleaned.
+            Assert.Equal({"fsaua.cfg"}, Directory.GetFiles(Path.Combine(box.Root, "FSAUA"), "*", SearchOption.AllDirectories).Select(AddressOf Path.GetFileName))
+            Assert.Empty(Directory.GetFiles(Path.Combine(box.Root, "FSAUS.PM"), "*", SearchOption.AllDirectories))
+            Assert.NotEmpty(Directory.GetFiles(Path.Combine(Cache, "FSAUA", "content")))
             Assert.Empty(Directory.GetFiles(Path.Combine(box.Root, "Common", "Spool")))
             Dim resetLog = File.ReadAllText(Path.Combine(box.Start, "reset.log"))
             Assert.Contains("Deleted: " & Path.Combine(box.Root, "Common", "Spool"), resetLog.Replace("\", "/"))
@@ -89,8 +92,37 @@ Public Class MaintenanceTests
             box.Show()
             box.Click("ResetAUA", "Yes")
             Assert.StartsWith("Unsupported JalviBex Installation detected.", box.Messages.Last())
-            Assert.NotEmpty(Directory.GetFiles(Path.Combine(Cache, "FSAUA", "content")))
+            Assert.NotEmpty(Directory.GetFiles(Path.Combine(box.Root, "FSAUA", "content")))
             Assert.Equal("Running", Sandbox.ServiceStatus("fsma"))
+
+            ' A 9 elsewhere than in the major version is no version 9.
+            Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex\FSAVCSIN", "CurrentVersion", "10.90")
+            box.Click("ResetAUA", "Yes")
+            Assert.Single(box.Messages)
+            Assert.Empty(Directory.GetFiles(Path.Combine(box.Root, "FSAUA", "content")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ResetGoesOnPastAMissingServiceFolderOrLog()
+        Using box As New Sandbox("corporate")
+            Registry.LocalMachine.DeleteSubKeyTree("SYSTEM\CurrentControlSet\Services\fsma")
+            Directory.Delete(Path.Combine(box.Root, "Common", "Spool"), True)
+            box.Show()
+            box.Click("ResetAUA", "Yes")
+            Assert.Equal({"fsaua.cfg"}, Directory.GetFiles(Path.Combine(box.Root, "FSAUA"), "*", SearchOption.AllDirectories).Select(AddressOf Path.GetFileName))
+            Assert.Contains(Sandbox.Entry("RESET AUA/AUS", "ERROR - "), box.Log())
+            Assert.True(box.Item("ResetAUA").Enabled)
+        End Using
+        Using box As New Sandbox("consumer")
+            Directory.Delete(Path.Combine(Cache, "FSAUA", "segmentation_rules"), True)
+            File.Delete(Path.Combine(Cache, "Logs", "FSAUA", "fsaua.log"))
+            Directory.Delete(Path.Combine(box.Root, "FSAUA"), True)
+            box.Show()
+            box.Click("ResetAUA", "Yes")
+            Assert.Empty(Directory.GetFiles(Path.Combine(Cache, "FSAUA"), "*", SearchOption.AllDirectories))
+            Assert.Equal("Running", Sandbox.ServiceStatus("fshoster"))
+            Assert.True(box.Item("ResetAUA").Enabled)
         End Using
     End Sub
 
