@@ -989,11 +989,14 @@ Partial Public Class weltanor
                 If My.Computer.FileSystem.FileExists(installdir & "\Anti-Virus\minifilter\fsgk.bak") Then
                     My.Computer.FileSystem.DeleteFile(installdir & "\Anti-Virus\minifilter\fsgk.bak")
                 End If
+                If My.Computer.FileSystem.FileExists(installdir & "\Anti-Virus\minifilter\fsgk.sys") Then
+                    My.Computer.FileSystem.CopyFile(installdir & "\Anti-Virus\minifilter\fsgk.sys", installdir & "\Anti-Virus\minifilter\fsgk.bak", True)
+                End If
                 If My.Computer.FileSystem.FileExists(installdir & "\Anti-Virus\upd_fsgk.sys") Then
                     My.Computer.FileSystem.DeleteFile(installdir & "\Anti-Virus\upd_fsgk.sys")
                 End If
-                ' Restore prefers fsgk.old saved when GKD was enabled; fsgk.bak is the source only
-                ' when fsgk.old is missing.
+                ' Restore prefers fsgk.old saved when GKD was enabled; fsgk.bak, the copy of the
+                ' driver in place just made above, is the source only when fsgk.old is missing.
                 If My.Computer.FileSystem.FileExists(installdir & "\Anti-Virus\minifilter\fsgk.old") Then
                     My.Computer.FileSystem.CopyFile(installdir & "\Anti-Virus\minifilter\fsgk.old", installdir & "\Anti-Virus\minifilter\fsgk.sys", True)
                 Else
@@ -1021,6 +1024,9 @@ Partial Public Class weltanor
                 'whether the fsgk.sys is beeing used we delete, rename it
                 If My.Computer.FileSystem.FileExists(fspath & "Anti-Virus\minifilter\fsgk.bak") Then
                     My.Computer.FileSystem.DeleteFile(fspath & "Anti-Virus\minifilter\fsgk.bak")
+                End If
+                If My.Computer.FileSystem.FileExists(fspath & "Anti-Virus\minifilter\fsgk.sys") Then
+                    My.Computer.FileSystem.CopyFile(fspath & "Anti-Virus\minifilter\fsgk.sys", fspath & "Anti-Virus\minifilter\fsgk.bak", True)
                 End If
                 If My.Computer.FileSystem.FileExists(fspath & "Anti-Virus\upd_fsgk.sys") Then
                     My.Computer.FileSystem.DeleteFile(fspath & "Anti-Virus\upd_fsgk.sys")

@@ -94,6 +94,22 @@ Public Class ApplyTests
     End Sub
 
     <Fact>
+    Public Sub DisablingGkdWithoutSavedDriverStillResetsItsKeysAndFlag()
+        For Each edition In {"corporate", "consumer"}
+            Using box As New Sandbox(edition)
+                box.Show()
+                box.Tick("GKD")
+                box.Click("Apply")
+                File.Delete(Directory.GetFiles(box.Root, "fsgk.old", SearchOption.AllDirectories).Single())
+                box.Item("GKD").Checked = False
+                box.Click("Apply")
+                Assert.Equal(0, Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\JalviBex Gatekeeper\Parameters", "DbgLogCtrl", Nothing))
+                Assert.Equal("0", box.Flag("gkddbg"))
+            End Using
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ApplyWithoutProductStopsBeforeAnyChange()
         Using box As New Sandbox()
             box.Show()
