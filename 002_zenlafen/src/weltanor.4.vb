@@ -127,7 +127,7 @@ Partial Public Class weltanor
 
         'Delete the old zip file if it exists
         Try
-            If My.Computer.FileSystem.DirectoryExists(splunk & "\LatestDebugBins.zip") Then
+            If My.Computer.FileSystem.FileExists(splunk & "\LatestDebugBins.zip") Then
                 My.Computer.FileSystem.DeleteFile(splunk & "\LatestDebugBins.zip")
             End If
 
@@ -175,6 +175,8 @@ Partial Public Class weltanor
             inputstream.Close()
 
         Catch ex As Exception
+            If ostream IsNot Nothing Then ostream.Close()
+            If inputstream IsNot Nothing Then inputstream.Close()
             inst.LogEx("Logfile.log", "Update", ex)
             MsgBox("Debug Binaries have not been updated. See logfile.log for more information or contact JalviBex Customer Care.", , "Update failed")
             Enable_Controls()
@@ -207,11 +209,15 @@ Partial Public Class weltanor
         inst.LogEvt("Logfile.log", "UPDATE ", "Unzipping latest binaries")
 
         Try
-            Dim zipFileToOpen As String = splunk & "LatestDebugBins.zip"
+            Dim zipFileToOpen As String = splunk & "\LatestDebugBins.zip"
             Dim targetFolder As String = splunk & "\dbgbins\"
 
             Using zip As ZipFile = ZipFile.Read(zipFileToOpen)
                 For Each e_Zip As ZipEntry In zip
+                    ' As in the local update, an entry whose path leads out of dbgbins stops the update.
+                    If Not Path.GetFullPath(Path.Combine(targetFolder, e_Zip.FileName)).StartsWith(Path.GetFullPath(targetFolder), StringComparison.OrdinalIgnoreCase) Then
+                        Throw New IOException("Archive entry lies outside the target folder: " & e_Zip.FileName)
+                    End If
                     e_Zip.Extract(targetFolder, ExtractExistingFileAction.OverwriteSilently)
                 Next
             End Using

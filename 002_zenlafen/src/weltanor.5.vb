@@ -56,7 +56,15 @@ Partial Public Class weltanor
         End If
         'RUNS STRING CHECK: IF FOUND IN STRING RUNS FILE COPY/MOVE
         If InStr(filePath, "LatestDebugBins.zip") > 0 Then
-            File.Copy(filePath, varCD & "\LatestDebugBins.zip")
+            Try
+                File.Copy(filePath, varCD & "\LatestDebugBins.zip")
+            Catch ex As Exception
+                logfile.LogEx("Logfile.log", "Update", ex)
+                MsgBox("Debug Binaries have not been updated. See logfile.log for more information or contact JalviBex Customer Care.", MsgBoxStyle.OkOnly, "Update failed")
+                Call Enable_Controls()
+                ToolStripProgressBar1.ProgressBar.Value = 0
+                Exit Sub
+            End Try
         Else
             logfile.LogEvt("Logfile.log", "UPDATE ", "- ERROR - Given File does not meet requirements for Debug Binary Update File")
             MsgBox("Debug Binaries have not been updated. See logfile.log for more information or contact JalviBex Customer Care.", MsgBoxStyle.OkOnly, "Update failed")
@@ -83,6 +91,8 @@ Partial Public Class weltanor
                 logfile.LogEx("Logfile.log", "Update", ex)
                 MsgBox("Debug Binaries have not been updated. See logfile.log for more information or contact JalviBex Customer Care.", MsgBoxStyle.OkOnly, "Update failed")
                 Call Enable_Controls()
+                ToolStripProgressBar1.ProgressBar.Value = 0
+                Exit Sub
             End Try
             ToolStripProgressBar1.Increment(70)
             logfile.LogEvt("Logfile.log", "UPDATE ", "Unzipping latest binaries")
@@ -90,7 +100,7 @@ Partial Public Class weltanor
             Dim DirectoryToExtractTo As String
             Try
                 'extract code
-                ZipFileToExtract = varCD & "LatestDebugBins.zip"
+                ZipFileToExtract = varCD & "\LatestDebugBins.zip"
                 DirectoryToExtractTo = varCD & "\dbgbins\"
                 Using Zip1 As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(ZipFileToExtract)
                     Dim e1 As ZipEntry

@@ -24,6 +24,11 @@ Public Class UpdateTests
             Assert.Equal(Updated, box.Messages.Last())
             Assert.Equal("debug gksys/debug_x86/fsgk.sys", File.ReadAllText(Path.Combine(box.Start, "dbgbins", "gksys", "debug_x86", "fsgk.sys")).Trim())
             Assert.Equal(10, Directory.GetFiles(Path.Combine(box.Start, "dbgbins"), "*", SearchOption.AllDirectories).Length)
+
+            ' A start folder given without its closing separator.
+            Environment.SetEnvironmentVariable("__CD__", box.Start)
+            box.Click("updatebtn")
+            Assert.Equal(Updated, box.Messages.Last())
         End Using
     End Sub
 
@@ -37,6 +42,10 @@ Public Class UpdateTests
             Assert.Equal(Updated, box.Messages.Last())
             Assert.Equal("debug avh/upd_fsav32.exe", File.ReadAllText(Path.Combine(box.Start, "dbgbins", "avh", "upd_fsav32.exe")).Trim())
             Assert.False(File.Exists(Path.Combine(box.Start, "dbgbins", "stale.txt")))
+
+            Environment.SetEnvironmentVariable("__CD__", box.Start)
+            box.Click("UpdateBinsLocal")
+            Assert.Equal(Updated, box.Messages.Last())
         End Using
     End Sub
 
