@@ -11,7 +11,7 @@ Public Class dbgtool
         Dim Filler As Char = " "
         ' The number comes from the VB Err object, not from ex. The feature is padded to 40
         ' columns but never cut short, and a Nothing feature throws here.
-        My.Computer.FileSystem.WriteAllText(CurDir() & "\" & LogFile, "[" & ProcessId.PadLeft(5, Filler) & "]" & WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False, FirstDayOfWeek.System).Substring(0, 3) & " " & MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False).Substring(0, 3) & " " & Day(My.Computer.Clock.LocalTime.Date.ToShortDateString()) & " " & HUDate & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  " & Feature.PadRight(40, Filler) & " - ERROR - " & Err.Number & " | " & ex.Message & vbCrLf, True)
+        My.Computer.FileSystem.WriteAllText(CurDir() & "\" & LogFile, "[" & ProcessId.PadLeft(5, Filler) & "]" & WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False, FirstDayOfWeek.Sunday).Substring(0, 3) & " " & MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False).Substring(0, 3) & " " & Day(My.Computer.Clock.LocalTime.Date.ToShortDateString()) & " " & HUDate & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  " & Feature.PadRight(40, Filler) & " - ERROR - " & Err.Number & " | " & ex.Message & vbCrLf, True)
     End Function
 
     Function LogEvt(LogFile As String, Feature As String, LogMessage As String)
@@ -22,28 +22,28 @@ Public Class dbgtool
         ' and print a blank message. A Nothing string compares equal to "" here, so it counts as
         ' empty.
         If LogMessage = "" And Feature = "" Then
-            My.Computer.FileSystem.WriteAllText(CurDir() & "\" & LogFile, "[" & ProcessId.PadLeft(5, Filler) & "]" & WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False, FirstDayOfWeek.System).Substring(0, 3) & " " & MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False).Substring(0, 3) & " " & Day(My.Computer.Clock.LocalTime.Date.ToShortDateString()) & " " & HUDate & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  " & "UNKNOWN".PadRight(40, Filler) & " - No Message" & vbCrLf, True)
+            My.Computer.FileSystem.WriteAllText(CurDir() & "\" & LogFile, "[" & ProcessId.PadLeft(5, Filler) & "]" & WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False, FirstDayOfWeek.Sunday).Substring(0, 3) & " " & MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False).Substring(0, 3) & " " & Day(My.Computer.Clock.LocalTime.Date.ToShortDateString()) & " " & HUDate & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  " & "UNKNOWN".PadRight(40, Filler) & " - No Message" & vbCrLf, True)
         ElseIf Feature = "" Then
-            My.Computer.FileSystem.WriteAllText(CurDir() & "\" & LogFile, "[" & ProcessId.PadLeft(5, Filler) & "]" & WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False, FirstDayOfWeek.System).Substring(0, 3) & " " & MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False).Substring(0, 3) & " " & Day(My.Computer.Clock.LocalTime.Date.ToShortDateString()) & " " & HUDate & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  " & "UNKNOWN".PadRight(40, Filler) & " - " & LogMessage & vbCrLf, True)
+            My.Computer.FileSystem.WriteAllText(CurDir() & "\" & LogFile, "[" & ProcessId.PadLeft(5, Filler) & "]" & WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False, FirstDayOfWeek.Sunday).Substring(0, 3) & " " & MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False).Substring(0, 3) & " " & Day(My.Computer.Clock.LocalTime.Date.ToShortDateString()) & " " & HUDate & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  " & "UNKNOWN".PadRight(40, Filler) & " - " & LogMessage & vbCrLf, True)
         ElseIf LogMessage = "" Then
-            My.Computer.FileSystem.WriteAllText(CurDir() & "\" & LogFile, "[" & ProcessId.PadLeft(5, Filler) & "]" & WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False, FirstDayOfWeek.System).Substring(0, 3) & " " & MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False).Substring(0, 3) & " " & Day(My.Computer.Clock.LocalTime.Date.ToShortDateString()) & " " & HUDate & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  " & Feature.PadRight(40, Filler) & " - No Message" & vbCrLf, True)
-        Else : My.Computer.FileSystem.WriteAllText(CurDir() & "\" & LogFile, "[" & ProcessId.PadLeft(5, Filler) & "]" & WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False, FirstDayOfWeek.System).Substring(0, 3) & " " & MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False).Substring(0, 3) & " " & Day(My.Computer.Clock.LocalTime.Date.ToShortDateString()) & " " & HUDate & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  " & Feature.PadRight(40, Filler) & " - " & LogMessage & vbCrLf, True)
+            My.Computer.FileSystem.WriteAllText(CurDir() & "\" & LogFile, "[" & ProcessId.PadLeft(5, Filler) & "]" & WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False, FirstDayOfWeek.Sunday).Substring(0, 3) & " " & MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False).Substring(0, 3) & " " & Day(My.Computer.Clock.LocalTime.Date.ToShortDateString()) & " " & HUDate & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  " & Feature.PadRight(40, Filler) & " - No Message" & vbCrLf, True)
+        Else : My.Computer.FileSystem.WriteAllText(CurDir() & "\" & LogFile, "[" & ProcessId.PadLeft(5, Filler) & "]" & WeekdayName(Weekday(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False, FirstDayOfWeek.Sunday).Substring(0, 3) & " " & MonthName(Month(My.Computer.Clock.LocalTime.Date.ToShortDateString()), False).Substring(0, 3) & " " & Day(My.Computer.Clock.LocalTime.Date.ToShortDateString()) & " " & HUDate & " " & Year(My.Computer.Clock.LocalTime.Date) & "(4):  " & Feature.PadRight(40, Filler) & " - " & LogMessage & vbCrLf, True)
         End If
     End Function
 
     Function StartSvc(SrvName As String)
-        With New ServiceProcess.ServiceController(SrvName)
-            .Start()
+        Using service As New ServiceProcess.ServiceController(SrvName)
+            service.Start()
             ' WaitForStatus has no timeout, so this blocks until the service reports Running.
-            .WaitForStatus(ServiceProcess.ServiceControllerStatus.Running)
-        End With
+            service.WaitForStatus(ServiceProcess.ServiceControllerStatus.Running)
+        End Using
     End Function
 
     Function StopSvc(SrvName As String)
-        With New ServiceProcess.ServiceController(SrvName)
-            .Stop()
+        Using service As New ServiceProcess.ServiceController(SrvName)
+            service.Stop()
             ' This blocks with no timeout until the service reports Stopped.
-            .WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped)
-        End With
+            service.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped)
+        End Using
     End Function
 End Class

@@ -12,6 +12,7 @@ Namespace System.ServiceProcess
     End Enum
 
     Public Class ServiceController
+        Implements IDisposable
         Private ReadOnly ServiceName As String
 
         Public Sub New(name As String)
@@ -49,6 +50,10 @@ Namespace System.ServiceProcess
             Do Until Status() = desired.ToString()
                 Threading.Thread.Sleep(100)
             Loop
+        End Sub
+
+        ' Holds no handle: the state lives in the registry.
+        Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
 End Namespace
