@@ -79,6 +79,7 @@ Partial Public Class weltanor
             If osstring = "winxp_64" Then
                 MsgBox("Windows XP 64-Bit is not supported!", , "OS not supported")
                 Application.Exit()
+                Exit Sub
             ElseIf dotnetver = "" And (osstring = "winxp_32" Or osstring = "win2003_32" Or osstring = "win2003_64") Then
                 result = MsgBox("Please download .NET Framework 4.0." & vbNewLine & "By clicking 'OK' your preferred browser will open and navigate you to Microsoft's download location.", MsgBoxStyle.Information + MsgBoxStyle.OkCancel, ".NET Framework 4.0 missing")
                 If result = MsgBoxResult.Ok Then
@@ -372,9 +373,10 @@ Partial Public Class weltanor
 
         Dim result As MsgBoxResult = MsgBox("Do you really want to exit JalviBex Debugging Tools?", MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.Question, "JalviBex Debugging Tools")
         ' Application.Exit runs only after Yes. Answering No leaves the form open and logs
-        ' nothing.
+        ' nothing. The question was asked here, so FormClosing doesn't ask it again.
         If result = MsgBoxResult.Yes Then
             dbgtool.LogEvt("Logfile.log", "DbgTools", "### Logfile closed ###")
+            RemoveHandler Me.FormClosing, AddressOf Form1_FormClosing
             Application.Exit()
         End If
     End Sub

@@ -446,6 +446,7 @@ Partial Public Class weltanor
             Dim curTime2 As String = Date.Now.ToString("HH:mm:ss")
             Dim curDate2 As Char = " "c
             inst.LogEx("Logfile.log", "Update", ex)
+            MsgBox("Logs have not been collected. See logfile.log for more information or contact JalviBex Customer Care.", , "Collecting logs failed")
 
         End Try
     End Sub
