@@ -26,7 +26,6 @@ Partial Public Class weltanor
         Dim dbg As New DbgTools.dbgtool
         Dim pname As String
         Dim OSver As System.Version = System.Environment.OSVersion.Version
-        Dim start_all_time As String
         ' debugbinpath is the folder whose dbgbins subfolders (nif, gkhsm, gksys, uss, avh) hold
         ' the debug builds copied in below.
         Dim debugbinpath As String = Environ("__CD__")
@@ -41,17 +40,11 @@ Partial Public Class weltanor
         Dim avh_key As String = ""
         Dim ccf_key As String = ""
         Dim aua_key As String = ""
-        Dim pid As String = System.Diagnostics.Process.GetCurrentProcess.Id.ToString
-        Dim ServiceController As New ServiceController("FSGKHS")
-        Dim fsgkcontroller As New ServiceController("JalviBex Gatekeeper")
-        Dim fshoster As New ServiceController("fshoster")
         Dim fspath As String
         Dim binpath As String
         Dim regpath As String
         Dim corpath As String
         Dim corregpath As String
-        start_all_time = DateTime.Now.ToString("HH:mm:ss")
-        Dim colorChar As Char = " "c
         Dim scappdir As String
 
         ' A state flag that was never written reads back as Nothing. VB string comparison treats

@@ -11,9 +11,6 @@ Partial Public Class weltanor
 
     Private Sub weltanor_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim FNPPath As String = Environ("__CD__")
-        Dim proc As String = Process.GetCurrentProcess.Id.ToString
-        Dim timestr As String = DateTime.Now.ToString("HH:mm:ss")
-        Dim delim As Char = " "
         Dim result As MsgBoxResult
         Dim vv As String = ""
 
@@ -339,7 +336,6 @@ Partial Public Class weltanor
     End Sub
 
     Private Sub AboutToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutToolStripMenuItem.Click
-        Dim aboutbox As New AboutBox1
 
         AboutBox1.ShowDialog()
     End Sub
@@ -350,9 +346,6 @@ Partial Public Class weltanor
     ''' </summary>
     Private Sub Form1_FormClosing(ByVal sender As Object, _
     ByVal e As FormClosingEventArgs) Handles Me.FormClosing
-        Dim proc As String = Process.GetCurrentProcess.Id.ToString
-        Dim timestr As String = DateTime.Now.ToString("HH:mm:ss")
-        Dim delim As Char = " "
         Dim dbgtool As New DbgTools.dbgtool
 
         Dim result As MsgBoxResult
@@ -366,9 +359,6 @@ Partial Public Class weltanor
     End Sub
 
     Private Sub ExitToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitToolStripMenuItem1.Click
-        Dim proc As String = Process.GetCurrentProcess.Id.ToString
-        Dim timestr As String = DateTime.Now.ToString("HH:mm:ss")
-        Dim delim As Char = " "
         Dim dbgtool As New DbgTools.dbgtool
 
         Dim result As MsgBoxResult = MsgBox("Do you really want to exit JalviBex Debugging Tools?", MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.Question, "JalviBex Debugging Tools")

@@ -20,20 +20,13 @@ Partial Public Class weltanor
         ' and started.
         Dim fshostersvc As New ServiceProcess.ServiceController("fshoster")
 
-        Dim InstallationDrive, FSAUApath, OSPlatform, uTime As String
+        Dim FSAUApath As String
         Dim Arch, WFSVersion, InstallDIR, ProductType, WFSConsumerREG, WFSCorporateREG, ProgramDir, uProgramDir As String
         Dim ProductList As String = Nothing
-        Dim delAuaTempFolder As String = Nothing
-        Dim fscstartupkey As String = Nothing
-        Dim delspoolfile As String = Nothing
         Dim delpresentationsfile As String = Nothing
 
-        Dim dIDBfile As String = Nothing
         Dim delresources_tblfile As String = Nothing
-        Dim cidbfile As String = Nothing
-        Dim cpresentationsfile As String = Nothing
         Dim osVersion As Version = Environment.OSVersion.Version
-        Dim Osacd = Environ$("__CD__")
         Dim CommonAppDataFolder = Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData)
         Dim osver As String = My.Computer.Info.OSFullName
         ' The temp path comes from the machine-level TEMP variable, not the user's, and ends in a

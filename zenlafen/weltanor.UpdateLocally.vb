@@ -11,12 +11,7 @@ Partial Public Class weltanor
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click, UpdateBinsLocal.Click
         'VARIABLES & CLASSES
-        Dim tempfile2 As String = Environ("appdata") 'finding out the appdata folder location
         Dim varCD As String = Environ("__CD__") 'finding out the current working directory
-        'VARIABLES for log function
-        Dim log_pid As String = Process.GetCurrentProcess.Id.ToString
-        Dim log_time As String = DateTime.Now.ToString("HH:mm:ss")
-        Dim log_space As Char = " "c
         Dim logfile As New dbgtool() 'CLASS dbgtool
 
 
@@ -153,9 +148,6 @@ Partial Public Class weltanor
     Private Sub ShowLogfile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ShowLogfile.Click
         Dim varCD As String = Environ("__CD__") 'finding out the current working directory
 
-        Dim log_pid As String = Process.GetCurrentProcess.Id.ToString
-        Dim log_time As String = DateTime.Now.ToString("HH:mm:ss")
-        Dim log_space As Char = " "c
         Dim logfile As New dbgtool() 'CLASS dbgtool
         If My.Computer.FileSystem.FileExists(varCD & "\Logfile.log") = True Then
             ' Starting a file path opens the log in the program associated with .log files.

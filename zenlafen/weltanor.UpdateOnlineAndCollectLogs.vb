@@ -17,13 +17,7 @@ Partial Public Class weltanor
         Dim avh_Checked As String
         Dim ccf_Checked As String
         Dim aua_Checked As String
-        Dim proc As String
-        Dim curTime As String
-        Dim curDate As Char
         Dim tool As dbgtool
-        proc = Process.GetCurrentProcess.Id.ToString
-        curTime = Date.Now.ToString("HH:mm:ss")
-        curDate = " "c
 
         'Set value of variables
         nif_Checked = ""
@@ -105,18 +99,11 @@ Partial Public Class weltanor
         'declare local variables
         Dim buffer(1023) As Byte
 
-        Dim temp As String = Environ("appdata")
         Dim splunk As String = Environ("__CD__")
         Dim inst As DbgTools.dbgtool
         Dim inputstream As System.IO.Stream
         Dim ostream As System.IO.Stream
-        Dim proc As String
-        Dim curTime As String
-        Dim curDate As Char
 
-        proc = Process.GetCurrentProcess.Id.ToString
-        curTime = Date.Now.ToString("HH:mm:ss")
-        curDate = " "c
         inst = New DbgTools.dbgtool
 
         ToolStripProgressBar1.Increment(20)
@@ -243,8 +230,6 @@ Partial Public Class weltanor
         Dim inst As New dbgtool
         Dim whatInstalled As String
         Dim state As String
-        Dim counter As Integer
-        Dim index As Integer
         Dim osVersion As String
         Dim regValueCL As String
         Dim tempFolder As String
@@ -254,10 +239,7 @@ Partial Public Class weltanor
         Dim progRoot32 As String
         Dim confInstallPath As String
         Dim progRoot64 As String
-        Dim curTime As String
         Dim versionNumber As System.Version
-        Dim curDate As Char
-        Dim proc As String
 
 
         Try
@@ -269,11 +251,6 @@ Partial Public Class weltanor
             corpInstallPath = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\JalviBex\CCF", "InstallationFolder", Nothing)
             progRoot64 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
             progRoot32 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
-            proc = Process.GetCurrentProcess.Id.ToString
-            curTime = Date.Now.ToString("HH:mm:ss")
-            curDate = " "c
-            counter = 0
-            index = 0
             osVersion = ""
             regValueGPC = ""
             regValueCL = ""
@@ -442,9 +419,6 @@ Partial Public Class weltanor
             inst.LogEvt("Logfile.log", "Collect Logs ", "FSDIAG started. Collecting logs finished.")
 
         Catch ex As Exception
-            Dim proc2 As String = Process.GetCurrentProcess.Id.ToString
-            Dim curTime2 As String = Date.Now.ToString("HH:mm:ss")
-            Dim curDate2 As Char = " "c
             inst.LogEx("Logfile.log", "Update", ex)
             MsgBox("Logs have not been collected. See logfile.log for more information or contact JalviBex Customer Care.", , "Collecting logs failed")
 
@@ -455,12 +429,6 @@ Partial Public Class weltanor
     Private Sub ContentsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ContentsToolStripMenuItem.Click
         Dim currentFolder As String = Environ("__CD__")
         Dim tool As dbgtool
-        Dim curTime As String
-        Dim curDate As Char
-        Dim proc As String
-        proc = Process.GetCurrentProcess.Id.ToString
-        curTime = Date.Now.ToString("HH:mm:ss")
-        curDate = " "c
         tool = New dbgtool
         If My.Computer.FileSystem.FileExists(currentFolder & "\readme.txt") Then
             System.Diagnostics.Process.Start(currentFolder & "\readme.txt")

@@ -35,9 +35,6 @@ Partial Public Class weltanor
     ''' </summary>
     Public Sub Enable_Controls()
         Dim path As String
-        Dim PID As String = Process.GetCurrentProcess.Id.ToString
-        Dim timer As String = DateTime.Now.ToString("HH:mm:ss")
-        Dim sp As Char = " "
         Dim DbgTools As New DbgTools.dbgtool
         Dim ProductType As String = ""
 
