@@ -41,10 +41,10 @@ Partial Public Class weltanor
         Dim ccf_key As String = ""
         Dim aua_key As String = ""
         Dim fspath As String
-        Dim binpath As String
-        Dim regpath As String
-        Dim corpath As String
-        Dim corregpath As String
+        Dim consumerDir32 As String
+        Dim corporateDir32 As String
+        Dim consumerDir64 As String
+        Dim corporateDir64 As String
         Dim scappdir As String
 
         ' A state flag that was never written reads back as Nothing. VB string comparison treats
@@ -70,18 +70,18 @@ Partial Public Class weltanor
             aua_key = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FSDBGTools\dbg", "auadbg", Nothing)
         End If
 
-        corpath = ""
-        binpath = ""
-        corregpath = ""
-        regpath = ""
+        consumerDir64 = ""
+        consumerDir32 = ""
+        corporateDir64 = ""
+        corporateDir32 = ""
         ' All four lookups share one Try. An exception on one leaves it, and every lookup after
         ' it, at the "" assigned above. A value that simply does not exist returns Nothing without
         ' throwing.
         Try
-            corpath = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\JalviBex\CCF", "InstallationFolder", Nothing)
-            binpath = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\JalviBex\CCF", "InstallationFolder", Nothing)
-            corregpath = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
-            regpath = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
+            consumerDir64 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\JalviBex\CCF", "InstallationFolder", Nothing)
+            consumerDir32 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\JalviBex\CCF", "InstallationFolder", Nothing)
+            corporateDir64 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
+            corporateDir32 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
         Catch ex As Exception
             dbg.LogEx("Logfile.log", "Apply", ex)
         End Try
@@ -155,19 +155,19 @@ Partial Public Class weltanor
         If prod = "corporate" And System.Environment.Is64BitOperatingSystem = True Then
             ' Corporate takes the PrilaNix InstallationRootDirectory and consumer takes the CCF
             ' InstallationFolder. Only consumer sets fspath, so for corporate it stays "".
-            installdir = corregpath
+            installdir = corporateDir64
         ElseIf prod = "corporate" And System.Environment.Is64BitOperatingSystem = False Then
-            installdir = regpath
+            installdir = corporateDir32
         ElseIf prod = "consumer" And System.Environment.Is64BitOperatingSystem = True Then
-            installdir = corpath
+            installdir = consumerDir64
             ' fspath is built by plain concatenation, so the CCF InstallationFolder value must end
             ' in a backslash. Example: "C:\Inst\" gives "C:\Inst\apps\ComputerSecurity\". The
             ' consumer branches of SMGK, GKD and USS work in fspath. AVH and AUA use installdir
             ' for both editions.
-            fspath = corpath & "apps\ComputerSecurity\"
+            fspath = consumerDir64 & "apps\ComputerSecurity\"
         ElseIf prod = "consumer" And System.Environment.Is64BitOperatingSystem = False Then
-            installdir = binpath
-            fspath = binpath & "apps\ComputerSecurity\"
+            installdir = consumerDir32
+            fspath = consumerDir32 & "apps\ComputerSecurity\"
         End If
 
         'DEBUG Start creating log table###########################################################

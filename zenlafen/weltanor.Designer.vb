@@ -58,7 +58,7 @@ Partial Public Class weltanor
         Me.collect = New System.Windows.Forms.Button
         Me.Label1 = New System.Windows.Forms.Label
         Me.PictureBox1 = New System.Windows.Forms.PictureBox
-        Me.Button1 = New System.Windows.Forms.Button
+        Me.updateLocalBtn = New System.Windows.Forms.Button
         Me.AUA = New System.Windows.Forms.CheckBox
         Me.ResetAUA = New System.Windows.Forms.Button
         Me.Panel1 = New System.Windows.Forms.Panel
@@ -315,14 +315,14 @@ Partial Public Class weltanor
         Me.PictureBox1.TabIndex = 13
         Me.PictureBox1.TabStop = False
         '
-        'Button1
+        'updateLocalBtn
         '
-        Me.Button1.Location = New System.Drawing.Point(219, 140)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(149, 23)
-        Me.Button1.TabIndex = 14
-        Me.Button1.Text = "Update Debug Files Locally"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.updateLocalBtn.Location = New System.Drawing.Point(219, 140)
+        Me.updateLocalBtn.Name = "updateLocalBtn"
+        Me.updateLocalBtn.Size = New System.Drawing.Size(149, 23)
+        Me.updateLocalBtn.TabIndex = 14
+        Me.updateLocalBtn.Text = "Update Debug Files Locally"
+        Me.updateLocalBtn.UseVisualStyleBackColor = True
         '
         'AUA
         '
@@ -362,7 +362,7 @@ Partial Public Class weltanor
         Me.ClientSize = New System.Drawing.Size(379, 274)
         Me.Controls.Add(Me.ResetAUA)
         Me.Controls.Add(Me.AUA)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.updateLocalBtn)
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.PictureBox1)
         Me.Controls.Add(Me.MenuStrip1)
@@ -420,7 +420,7 @@ Partial Public Class weltanor
     Friend WithEvents collect As System.Windows.Forms.Button
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
-    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents updateLocalBtn As System.Windows.Forms.Button
     Friend WithEvents ShowLogfile As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents UpdateBinsLocal As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents AUA As System.Windows.Forms.CheckBox

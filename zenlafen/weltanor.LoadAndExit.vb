@@ -10,9 +10,9 @@ Partial Public Class weltanor
     Inherits System.Windows.Forms.Form
 
     Private Sub weltanor_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim FNPPath As String = Environ("__CD__")
+        Dim currentFolder As String = Environ("__CD__")
         Dim result As MsgBoxResult
-        Dim vv As String = ""
+        Dim storedVersion As String = ""
 
         'Check OS version and .NET framework
         Dim osVer1 As System.Version = System.Environment.OSVersion.Version
@@ -95,9 +95,9 @@ Partial Public Class weltanor
                 End If
             End If
 
-            Dim cppversion As String = "n/a"
+            Dim ProductType As String = "n/a"
             Dim reg As String
-            Dim regNT As String
+            Dim installedProduct As String
             ' On 64-bit Windows the product's keys are read from the 32-bit registry view under
             ' Wow6432Node.
             If Environment.Is64BitOperatingSystem = True Then
@@ -109,31 +109,31 @@ Partial Public Class weltanor
             ' InStr returns 0 for a Nothing string, so a missing InstallationDirectory counts as
             ' "corporate". A nonzero position is treated as True.
             If InStr(reg, "ComputerSecurity") Then
-                cppversion = "consumer"
+                ProductType = "consumer"
             Else
-                cppversion = "corporate"
+                ProductType = "corporate"
             End If
 
             If Environment.Is64BitOperatingSystem = True Then
-                regNT = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex\JalviBex GUI\PUB", "ProductName", Nothing)
+                installedProduct = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex\JalviBex GUI\PUB", "ProductName", Nothing)
             Else
-                regNT = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex\JalviBex GUI\PUB", "ProductName", Nothing)
+                installedProduct = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex\JalviBex GUI\PUB", "ProductName", Nothing)
             End If
 
             ' CCF is disabled for corporate and AVH for consumer. Other checkboxes stay enabled.
-            If cppversion = "corporate" Then
+            If ProductType = "corporate" Then
                 'CCF is not available in corporate version -> disabling checkbox
                 CCF.Enabled = False
 
                 'at the moment it is hard to see if the product is a standalone or a workstation product due to the C3 version GUI.
                 'This is something under investigation. Until then, we will asume that the user knows if he is using NI or WS.
                 'Therefore we will still show the user the option to debug NI -> in case a user debug WS by accident, the users libraries are intact.
-                If InStr(regNT, "Workstations") = -1 Then
+                If InStr(installedProduct, "Workstations") = -1 Then
                     'NIF is not available in Workstation version -> disabling checkbox
                     NIF.Enabled = False
                 End If
 
-            ElseIf cppversion = "consumer" Then
+            ElseIf ProductType = "consumer" Then
 
                 'AVH is not available in consumer version -> disabling checkbox
                 AVH.Enabled = False
@@ -142,7 +142,7 @@ Partial Public Class weltanor
             'Check if Debug Binaries are available. If not, request user to download latest Debug binaries.
             'Checking for NIF Debug file to be present --> Most available product. This will tell us that binaries have been downloaded.
             'This is easier and more reliable than checking for every single possible file
-            If My.Computer.FileSystem.FileExists(FNPPath & "\dbgbins\gkhsm\fssm32.exe") = False Then
+            If My.Computer.FileSystem.FileExists(currentFolder & "\dbgbins\gkhsm\fssm32.exe") = False Then
                 ' The missing binaries are logged and reported, but startup continues.
                 dbgtool.LogEvt("Logfile.log", "Preparing DbgTools ", "No Debug Binaries detected. Requesting User to download latest Debug Binaries")
                 MsgBox("Debugging Tools was not able to find Debug Binaries. Please run ""Update Debug Bins"" to download latest Debug binaries from JalviBex.", MsgBoxStyle.Information, "No Debug Bins found")
@@ -153,13 +153,13 @@ Partial Public Class weltanor
 
                 ' The creation time of the dbgbins folder is logged as the last update. It only
                 ' reflects an update if updating recreates the folder.
-                datefile = IO.File.GetCreationTimeUtc(FNPPath & "\dbgbins")
+                datefile = IO.File.GetCreationTimeUtc(currentFolder & "\dbgbins")
                 dbgtool.LogEvt("Logfile.log", "Preparing DbgTools ", "Debug Binaries detected. Binaries were last updated (UTC): " & datefile)
 
             End If
 
-            dbgtool.LogEvt("Logfile.log", "Corporate or Consumer Product: ", cppversion)
-            dbgtool.LogEvt("Logfile.log", "Product Name: ", regNT)
+            dbgtool.LogEvt("Logfile.log", "Corporate or Consumer Product: ", ProductType)
+            dbgtool.LogEvt("Logfile.log", "Product Name: ", installedProduct)
 
         Catch ex As Exception
             ' A failure here is only logged, and the switch loading below still runs. Checkbox
@@ -265,10 +265,10 @@ Partial Public Class weltanor
 
             'Check if Registry key exists that contains DbgTools version
             'This allows us in future to see if DbgTools version has changed and if we need to update the debug.INI file setting.
-            vv = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\FSDBGTools", "version", Nothing)
+            storedVersion = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\FSDBGTools", "version", Nothing)
             ' This is written only when the value is absent, so it keeps the version of the first
             ' run rather than the current one.
-            If vv = "" Then
+            If storedVersion = "" Then
                 My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\FSDBGTools", "version", dbgver)
             End If
 
@@ -344,7 +344,7 @@ Partial Public Class weltanor
     ''' This runs for every close, including the window's close button. Answering No sets e.Cancel
     ''' so the form stays open.
     ''' </summary>
-    Private Sub Form1_FormClosing(ByVal sender As Object, _
+    Private Sub weltanor_FormClosing(ByVal sender As Object, _
     ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         Dim dbgtool As New DbgTools.dbgtool
 
@@ -366,7 +366,7 @@ Partial Public Class weltanor
         ' nothing. The question was asked here, so FormClosing doesn't ask it again.
         If result = MsgBoxResult.Yes Then
             dbgtool.LogEvt("Logfile.log", "DbgTools", "### Logfile closed ###")
-            RemoveHandler Me.FormClosing, AddressOf Form1_FormClosing
+            RemoveHandler Me.FormClosing, AddressOf weltanor_FormClosing
             Application.Exit()
         End If
     End Sub

@@ -21,8 +21,8 @@ Partial Public Class weltanor
         Dim fshostersvc As New ServiceProcess.ServiceController("fshoster")
 
         Dim FSAUApath As String
-        Dim Arch, WFSVersion, InstallDIR, ProductType, WFSConsumerREG, WFSCorporateREG, ProgramDir, uProgramDir As String
-        Dim ProductList As String = Nothing
+        Dim agentDir, WFSVersion, InstallDIR, ProductType, consumerDir64, consumerDir32, corporateDir64, corporateDir32 As String
+        Dim OSPlatform As String = Nothing
         Dim delpresentationsfile As String = Nothing
 
         Dim delresources_tblfile As String = Nothing
@@ -46,28 +46,28 @@ Partial Public Class weltanor
             ' These "" defaults survive only if the Try below throws. A missing value replaces
             ' them with Nothing.
             WFSVersion = ""
-            WFSConsumerREG = ""
-            WFSCorporateREG = ""
-            uProgramDir = ""
-            ProgramDir = ""
+            consumerDir64 = ""
+            consumerDir32 = ""
+            corporateDir64 = ""
+            corporateDir32 = ""
 
             'Get FS paths
             '**************************************************
             Try
                 ' Registry.GetValue returns Nothing when the key or value is missing, and the
                 ' result is converted implicitly to String. Only these four reads are inside the
-                ' Try; the Arch and version reads below are not.
-                WFSConsumerREG = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\JalviBex\CCF", "InstallationFolder", Nothing)
-                WFSCorporateREG = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\JalviBex\CCF", "InstallationFolder", Nothing)
-                uProgramDir = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
-                ProgramDir = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
+                ' Try; the agentDir and version reads below are not.
+                consumerDir64 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\JalviBex\CCF", "InstallationFolder", Nothing)
+                consumerDir32 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\JalviBex\CCF", "InstallationFolder", Nothing)
+                corporateDir64 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
+                corporateDir32 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
             Catch ex As Exception
                 dbgt.LogEx("Logfile.log", "RESET AUA/AUS", ex)
             End Try
 
             ' "n/a" is the fallback for an OS version not in the list. ProductType is always
             ' overwritten below.
-            ProductList = "n/a"
+            OSPlatform = "n/a"
             ProductType = "n/a"
             FSAUApath = ""
             InstallDIR = ""
@@ -81,23 +81,23 @@ Partial Public Class weltanor
             ToolStripProgressBar1.Increment(3)
             'Get Windows platform.
             If osVersion.Major = 5 And osVersion.Minor = 1 Then
-                ProductList = "winxp"
+                OSPlatform = "winxp"
             ElseIf osVersion.Major = 5 And osVersion.Minor = 2 Then
-                ProductList = "win2003"
+                OSPlatform = "win2003"
             ElseIf osVersion.Major = 6 And osVersion.Minor = 0 Then
-                ProductList = "winvista_2008"
+                OSPlatform = "winvista_2008"
             ElseIf osVersion.Major = 6 And osVersion.Minor = 1 Then
-                ProductList = "win7_2008"
+                OSPlatform = "win7_2008"
             ElseIf osVersion.Major = 6 And osVersion.Minor = 2 Then
                 ' Both 6.2 and 6.3 map to the same name.
-                ProductList = "win8_2012"
+                OSPlatform = "win8_2012"
             ElseIf osVersion.Major = 6 And osVersion.Minor = 3 Then
-                ProductList = "win8_2012"
+                OSPlatform = "win8_2012"
             End If
             If Environment.Is64BitOperatingSystem = False Then
-                ProductList += "_32"
+                OSPlatform += "_32"
             ElseIf Environment.Is64BitOperatingSystem Then
-                ProductList += "_64"
+                OSPlatform += "_64"
             End If
 
 
@@ -105,15 +105,15 @@ Partial Public Class weltanor
             If Environment.Is64BitOperatingSystem Then
                 ' The Management Agent folder is read from the registry view that matches the OS
                 ' bitness. Its text alone decides consumer versus corporate.
-                Arch = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex\Management Agent", "InstallationDirectory", Nothing)
+                agentDir = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex\Management Agent", "InstallationDirectory", Nothing)
             Else
-                Arch = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex\Management Agent", "InstallationDirectory", Nothing)
+                agentDir = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex\Management Agent", "InstallationDirectory", Nothing)
             End If
 
             ' InStr returns a 1-based position, which VB treats as True when it is nonzero. If
-            ' Arch is Nothing (the key is absent), InStr returns 0 and the product counts as
+            ' agentDir is Nothing (the key is absent), InStr returns 0 and the product counts as
             ' corporate.
-            If InStr(Arch, "ComputerSecurity") Then
+            If InStr(agentDir, "ComputerSecurity") Then
                 ProductType = "consumer"
             Else
                 ProductType = "corporate"
@@ -125,21 +125,21 @@ Partial Public Class weltanor
             If ProductType = "corporate" And Environment.Is64BitOperatingSystem = True Then
                 ' Corporate takes the PrilaNix root directory, using Wow6432Node on 64-bit and
                 ' the plain key on 32-bit.
-                InstallDIR = uProgramDir
+                InstallDIR = corporateDir64
             ElseIf ProductType = "corporate" And Environment.Is64BitOperatingSystem = False Then
-                InstallDIR = ProgramDir
+                InstallDIR = corporateDir32
             ElseIf ProductType = "consumer" And Environment.Is64BitOperatingSystem = True Then
-                InstallDIR = WFSConsumerREG
+                InstallDIR = consumerDir64
                 ' The registry folder is concatenated without a separator, so it has to end in a
                 ' backslash. For example, "C:\Program Files (x86)\JalviBex\" gives "C:\Program
                 ' Files (x86)\JalviBex\apps\ComputerSecurity\".
-                FSAUApath = WFSConsumerREG & "apps\" & "ComputerSecurity\"
+                FSAUApath = consumerDir64 & "apps\" & "ComputerSecurity\"
 
             ElseIf ProductType = "consumer" And Environment.Is64BitOperatingSystem = False Then
                 ' On a 32-bit OS the consumer folder comes from the CCF value read without
                 ' Wow6432Node.
-                InstallDIR = WFSCorporateREG
-                FSAUApath = WFSCorporateREG & "apps\" & "ComputerSecurity\"
+                InstallDIR = consumerDir32
+                FSAUApath = consumerDir32 & "apps\" & "ComputerSecurity\"
             End If
 
             ' Logfile.log records progress and exceptions, while reset.log lists every file that

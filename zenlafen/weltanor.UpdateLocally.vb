@@ -7,19 +7,19 @@ Partial Public Class weltanor
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Both the Button1 and UpdateBinsLocal buttons run this same update.
+    ''' The updateLocalBtn button and the UpdateBinsLocal menu item both run this same update.
     ''' </summary>
-    Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click, UpdateBinsLocal.Click
+    Private Sub updateLocalBtn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles updateLocalBtn.Click, UpdateBinsLocal.Click
         'VARIABLES & CLASSES
         Dim varCD As String = Environ("__CD__") 'finding out the current working directory
-        Dim logfile As New dbgtool() 'CLASS dbgtool
+        Dim dbg As New dbgtool()
 
 
         ' Controls stay disabled so a second click can't start an overlapping update. Every exit
         ' path re-enables them.
         Call Disable_Controls()
         ToolStripProgressBar1.Increment(25)
-        logfile.LogEvt("Logfile.log", "UPDATE ", "Updating latest binaries from local source")
+        dbg.LogEvt("Logfile.log", "UPDATE ", "Updating latest binaries from local source")
 
         'deleting LatestDebugBins.zip if its present
         Try
@@ -29,7 +29,7 @@ Partial Public Class weltanor
                 My.Computer.FileSystem.DeleteFile(varCD & "\LatestDebugBins.zip")
             End If
         Catch ex As Exception
-            logfile.LogEx("Logfile.log", "Update", ex)
+            dbg.LogEx("Logfile.log", "Update", ex)
         End Try
 
         '------ Open File Dialog for LatestDebugBins.zip ------'
@@ -54,14 +54,14 @@ Partial Public Class weltanor
             Try
                 File.Copy(filePath, varCD & "\LatestDebugBins.zip")
             Catch ex As Exception
-                logfile.LogEx("Logfile.log", "Update", ex)
+                dbg.LogEx("Logfile.log", "Update", ex)
                 MsgBox("Debug Binaries have not been updated. See logfile.log for more information or contact JalviBex Customer Care.", MsgBoxStyle.OkOnly, "Update failed")
                 Call Enable_Controls()
                 ToolStripProgressBar1.ProgressBar.Value = 0
                 Exit Sub
             End Try
         Else
-            logfile.LogEvt("Logfile.log", "UPDATE ", "- ERROR - Given File does not meet requirements for Debug Binary Update File")
+            dbg.LogEvt("Logfile.log", "UPDATE ", "- ERROR - Given File does not meet requirements for Debug Binary Update File")
             MsgBox("Debug Binaries have not been updated. See logfile.log for more information or contact JalviBex Customer Care.", MsgBoxStyle.OkOnly, "Update failed")
             Call Enable_Controls()
             ' The bar is reset so the next attempt starts counting from zero.
@@ -73,24 +73,24 @@ Partial Public Class weltanor
         If My.Computer.FileSystem.FileExists(varCD & "\LatestDebugBins.zip") = True Then
             Try
                 If My.Computer.FileSystem.DirectoryExists(varCD & "\dbgbins\") = False Then
-                    logfile.LogEvt("Logfile.log", "UPDATE ", "'dbgbins' folder does not exist: creating folder")
+                    dbg.LogEvt("Logfile.log", "UPDATE ", "'dbgbins' folder does not exist: creating folder")
                     My.Computer.FileSystem.CreateDirectory(varCD & "\dbgbins\")
                 Else
-                    logfile.LogEvt("Logfile.log", "UPDATE ", "'dbgbins' folder exists: deleting content and re-creating folder")
+                    dbg.LogEvt("Logfile.log", "UPDATE ", "'dbgbins' folder exists: deleting content and re-creating folder")
                     ' Deleting and re-creating the folder keeps files from an earlier archive out
                     ' of the new binaries.
                     My.Computer.FileSystem.DeleteDirectory(varCD & "\dbgbins\", FileIO.DeleteDirectoryOption.DeleteAllContents)
                     My.Computer.FileSystem.CreateDirectory(varCD & "\dbgbins\")
                 End If
             Catch ex As Exception
-                logfile.LogEx("Logfile.log", "Update", ex)
+                dbg.LogEx("Logfile.log", "Update", ex)
                 MsgBox("Debug Binaries have not been updated. See logfile.log for more information or contact JalviBex Customer Care.", MsgBoxStyle.OkOnly, "Update failed")
                 Call Enable_Controls()
                 ToolStripProgressBar1.ProgressBar.Value = 0
                 Exit Sub
             End Try
             ToolStripProgressBar1.Increment(70)
-            logfile.LogEvt("Logfile.log", "UPDATE ", "Unzipping latest binaries")
+            dbg.LogEvt("Logfile.log", "UPDATE ", "Unzipping latest binaries")
             Dim ZipFileToExtract As String
             Dim DirectoryToExtractTo As String
             Try
@@ -124,14 +124,14 @@ Partial Public Class weltanor
                         e1.Extract(DirectoryToExtractTo, ExtractExistingFileAction.OverwriteSilently)
                     Next
                 End Using
-                logfile.LogEvt("Logfile.log", "UPDATE ", "Unzipping done")
+                dbg.LogEvt("Logfile.log", "UPDATE ", "Unzipping done")
 
                 ToolStripProgressBar1.Increment(99)
                 MsgBox("Debug Binaries have been updated.", MsgBoxStyle.OkOnly, "Update Completed")
-                logfile.LogEvt("Logfile.log", "UPDATE ", "Updating Debug Binaries from local source completed")
+                dbg.LogEvt("Logfile.log", "UPDATE ", "Updating Debug Binaries from local source completed")
 
             Catch ex As Exception
-                logfile.LogEx("Logfile.log", "Update", ex)
+                dbg.LogEx("Logfile.log", "Update", ex)
                 MsgBox("Debug Binaries have not been updated. See logfile.log for more information or contact JalviBex Customer Care.", MsgBoxStyle.OkOnly, "Update failed")
                 Call Enable_Controls()
             End Try
@@ -140,7 +140,7 @@ Partial Public Class weltanor
         Else
             Call Enable_Controls()
             MsgBox("Local Debug Binaries have not been found.", MsgBoxStyle.OkOnly, "Update failed")
-            logfile.LogEvt("Logfile.log", "UPDATE ", "Updating Debug Binaries from local source failed: LatestDebugBins.zip not found")
+            dbg.LogEvt("Logfile.log", "UPDATE ", "Updating Debug Binaries from local source failed: LatestDebugBins.zip not found")
             ToolStripProgressBar1.ProgressBar.Value = 0
         End If
     End Sub
@@ -148,13 +148,13 @@ Partial Public Class weltanor
     Private Sub ShowLogfile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ShowLogfile.Click
         Dim varCD As String = Environ("__CD__") 'finding out the current working directory
 
-        Dim logfile As New dbgtool() 'CLASS dbgtool
+        Dim dbg As New dbgtool()
         If My.Computer.FileSystem.FileExists(varCD & "\Logfile.log") = True Then
             ' Starting a file path opens the log in the program associated with .log files.
             System.Diagnostics.Process.Start(varCD & "\Logfile.log")
         Else
             MsgBox("Logfile.log could not be found.", MsgBoxStyle.Information, "File not found")
-            logfile.LogEvt("Logfile.log", "LOGFILE ", "Logfile.log not found")
+            dbg.LogEvt("Logfile.log", "LOGFILE ", "Logfile.log not found")
         End If
 
     End Sub

@@ -99,7 +99,7 @@ Partial Public Class weltanor
         'declare local variables
         Dim buffer(1023) As Byte
 
-        Dim splunk As String = Environ("__CD__")
+        Dim currentFolder As String = Environ("__CD__")
         Dim inst As DbgTools.dbgtool
         Dim inputstream As System.IO.Stream
         Dim ostream As System.IO.Stream
@@ -114,8 +114,8 @@ Partial Public Class weltanor
 
         'Delete the old zip file if it exists
         Try
-            If My.Computer.FileSystem.FileExists(splunk & "\LatestDebugBins.zip") Then
-                My.Computer.FileSystem.DeleteFile(splunk & "\LatestDebugBins.zip")
+            If My.Computer.FileSystem.FileExists(currentFolder & "\LatestDebugBins.zip") Then
+                My.Computer.FileSystem.DeleteFile(currentFolder & "\LatestDebugBins.zip")
             End If
 
         Catch ex As Exception
@@ -142,7 +142,7 @@ Partial Public Class weltanor
 
             ToolStripProgressBar1.Increment(50)
             'open stream to write file
-            ostream = File.Create(splunk & "\LatestDebugBins.zip")
+            ostream = File.Create(currentFolder & "\LatestDebugBins.zip")
             'download from FTP and save into stream
             byteCounter = 1
 
@@ -177,13 +177,13 @@ Partial Public Class weltanor
         inst.LogEvt("Logfile.log", "UPDATE ", "Downloading latest binaries DONE")
 
         Try
-            If Not My.Computer.FileSystem.DirectoryExists(splunk & "\dbgbins\") Then
+            If Not My.Computer.FileSystem.DirectoryExists(currentFolder & "\dbgbins\") Then
                 inst.LogEvt("Logfile.log", "UPDATE ", "'dbgbins' folder does not exist: creating folder")
-                My.Computer.FileSystem.CreateDirectory(splunk & "\dbgbins\")
+                My.Computer.FileSystem.CreateDirectory(currentFolder & "\dbgbins\")
             Else
                 inst.LogEvt("Logfile.log", "UPDATE ", "'dbgbins' folder exists: deleting content and re-creating folder")
-                My.Computer.FileSystem.DeleteDirectory(splunk & "\dbgbins\", FileIO.DeleteDirectoryOption.DeleteAllContents)
-                My.Computer.FileSystem.CreateDirectory(splunk & "\dbgbins\")
+                My.Computer.FileSystem.DeleteDirectory(currentFolder & "\dbgbins\", FileIO.DeleteDirectoryOption.DeleteAllContents)
+                My.Computer.FileSystem.CreateDirectory(currentFolder & "\dbgbins\")
             End If
 
         Catch ex As Exception
@@ -196,8 +196,8 @@ Partial Public Class weltanor
         inst.LogEvt("Logfile.log", "UPDATE ", "Unzipping latest binaries")
 
         Try
-            Dim zipFileToOpen As String = splunk & "\LatestDebugBins.zip"
-            Dim targetFolder As String = splunk & "\dbgbins\"
+            Dim zipFileToOpen As String = currentFolder & "\LatestDebugBins.zip"
+            Dim targetFolder As String = currentFolder & "\dbgbins\"
 
             Using zip As ZipFile = ZipFile.Read(zipFileToOpen)
                 For Each e_Zip As ZipEntry In zip
@@ -229,16 +229,16 @@ Partial Public Class weltanor
     Private Sub collect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles collect.Click, CollectLogsToolStripMenuItem.Click
         Dim inst As New dbgtool
         Dim whatInstalled As String
-        Dim state As String
+        Dim ProductType As String
         Dim osVersion As String
         Dim regValueCL As String
         Dim tempFolder As String
         Dim exportFolderAppData As String
         Dim regValueGPC As String
-        Dim corpInstallPath As String
-        Dim progRoot32 As String
-        Dim confInstallPath As String
-        Dim progRoot64 As String
+        Dim consumerDir32 As String
+        Dim corporateDir32 As String
+        Dim consumerDir64 As String
+        Dim corporateDir64 As String
         Dim versionNumber As System.Version
 
 
@@ -247,15 +247,15 @@ Partial Public Class weltanor
             tempFolder = Environ("allusersprofile") & "\JalviBex\"
             exportFolderAppData = Environ("allusersprofile") & "\Application Data\JalviBex\"
             versionNumber = System.Environment.OSVersion.Version
-            confInstallPath = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\JalviBex\CCF", "InstallationFolder", Nothing)
-            corpInstallPath = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\JalviBex\CCF", "InstallationFolder", Nothing)
-            progRoot64 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
-            progRoot32 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
+            consumerDir64 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\JalviBex\CCF", "InstallationFolder", Nothing)
+            consumerDir32 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\JalviBex\CCF", "InstallationFolder", Nothing)
+            corporateDir64 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
+            corporateDir32 = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\PrilaNix\JalviBex", "InstallationRootDirectory", Nothing)
             osVersion = ""
             regValueGPC = ""
             regValueCL = ""
             whatInstalled = ""
-            state = ""
+            ProductType = ""
 
             'find what os is installed
             If versionNumber.Major = 5 And versionNumber.Minor = 1 Then 'windows xp
@@ -282,21 +282,21 @@ Partial Public Class weltanor
             End If
 
             If InStr(whatInstalled, "ComputerSecurity") Then
-                state = "consumer"
+                ProductType = "consumer"
             Else
-                state = "corporate"
+                ProductType = "corporate"
 
             End If
 
             'find where program is installed
-            If state = "corporate" And Environment.Is64BitOperatingSystem Then 'for corp 64bits OS
-                regValueGPC = progRoot64
-            ElseIf state = "corporate" And Not Environment.Is64BitOperatingSystem Then 'for corp 32 bits OS
-                regValueGPC = progRoot32
-            ElseIf state = "consumer" And Environment.Is64BitOperatingSystem Then ' for conumer 64bits OS
-                regValueGPC = confInstallPath
-            ElseIf state = "consumer" And Not Environment.Is64BitOperatingSystem Then 'for consumer
-                regValueGPC = corpInstallPath
+            If ProductType = "corporate" And Environment.Is64BitOperatingSystem Then 'for corp 64bits OS
+                regValueGPC = corporateDir64
+            ElseIf ProductType = "corporate" And Not Environment.Is64BitOperatingSystem Then 'for corp 32 bits OS
+                regValueGPC = corporateDir32
+            ElseIf ProductType = "consumer" And Environment.Is64BitOperatingSystem Then ' for conumer 64bits OS
+                regValueGPC = consumerDir64
+            ElseIf ProductType = "consumer" And Not Environment.Is64BitOperatingSystem Then 'for consumer
+                regValueGPC = consumerDir32
             End If
 
             If Environment.Is64BitOperatingSystem And (InStr(osVersion, "win7") Or InStr(osVersion, "win8") Or InStr(osVersion, "winvista")) Then
@@ -410,7 +410,7 @@ Partial Public Class weltanor
                 inst.LogEvt("Logfile.log", "Collect Logs ", "Calling Support Tool to create fsdiag package")
             End If
 
-            If state = "consumer" Then
+            If ProductType = "consumer" Then
                 Process.Start(regValueGPC & "\diagnostics\fsdiag.exe")
             Else
                 Process.Start(regValueGPC & "\common\fsdiag.exe")

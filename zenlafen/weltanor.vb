@@ -25,7 +25,7 @@ Partial Public Class weltanor
         active.Enabled = False
         updatebtn.Enabled = False
         collect.Enabled = False
-        Button1.Enabled = False
+        updateLocalBtn.Enabled = False
         ResetAUA.Enabled = False
     End Sub
 
@@ -35,7 +35,7 @@ Partial Public Class weltanor
     ''' </summary>
     Public Sub Enable_Controls()
         Dim path As String
-        Dim DbgTools As New DbgTools.dbgtool
+        Dim dbg As New DbgTools.dbgtool
         Dim ProductType As String = ""
 
         Try
@@ -81,7 +81,7 @@ Partial Public Class weltanor
                 active.Enabled = True
                 updatebtn.Enabled = True
                 collect.Enabled = True
-                Button1.Enabled = True
+                updateLocalBtn.Enabled = True
                 ResetAUA.Enabled = True
 
             End If
@@ -105,15 +105,15 @@ Partial Public Class weltanor
                 active.Enabled = True
                 updatebtn.Enabled = True
                 collect.Enabled = True
-                Button1.Enabled = True
+                updateLocalBtn.Enabled = True
                 ResetAUA.Enabled = True
 
             End If
 
         Catch ex As Exception
             ' Failures go to Logfile.log rather than to the user.
-            DbgTools.LogEx("Logfile.log", "Enable Controls", ex)
-            DbgTools.LogEx("Logfile.log", "Enable Controls", ex)
+            dbg.LogEx("Logfile.log", "Enable Controls", ex)
+            dbg.LogEx("Logfile.log", "Enable Controls", ex)
 
         End Try
     End Sub

@@ -54,12 +54,12 @@ Public Class UpdateTests
         Using box As New Sandbox("corporate", dbgbins:=False)
             box.Show()
             box.FileToOpen = Archive(Path.Combine(box.Start, "download"), "other.zip")
-            box.Click("Button1")
+            box.Click("updateLocalBtn")
             Assert.Equal(NotUpdated, box.Messages.Last())
             Assert.False(Directory.Exists(Path.Combine(box.Start, "dbgbins")))
 
             box.FileToOpen = Archive(Path.Combine(box.Start, "evil"), "LatestDebugBins.zip", "../escaped.txt")
-            box.Click("Button1")
+            box.Click("updateLocalBtn")
             Assert.Equal(NotUpdated, box.Messages.Last())
             Assert.Empty(Directory.GetFiles(box.Start, "escaped.txt", SearchOption.AllDirectories))
         End Using
