@@ -101,8 +101,8 @@ Partial Public Class weltanor
 
         Dim currentFolder As String = Environ("__CD__")
         Dim inst As DbgTools.dbgtool
-        Dim inputstream As System.IO.Stream
-        Dim ostream As System.IO.Stream
+        Dim inputstream As System.IO.Stream = Nothing
+        Dim ostream As System.IO.Stream = Nothing
 
         inst = New DbgTools.dbgtool
 
@@ -148,7 +148,7 @@ Partial Public Class weltanor
 
             'check for downloaded file
             While (byteCounter >= 1)
-                byteCounter = inputstream.Read(buffer, 0, 1024)
+                byteCounter = inputstream.Read(buffer, 0, buffer.Length)
                 If byteCounter > 0 Then
                     ostream.Write(buffer, 0, byteCounter)
                     bytesDownloaded = bytesDownloaded + byteCounter
